@@ -18,10 +18,7 @@ using Avalonia.Media;
 using Avalonia.Media.Imaging;
 using Avalonia.Threading;
 using Avalonia.VisualTree;
-using VideoUtilities.Core;
-using ZentaLix.Models;
 using ZentaLix.Services;
-using ZentaLix.Utils;
 
 namespace ZentaLix.Views;
 

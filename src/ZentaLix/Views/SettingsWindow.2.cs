@@ -14,7 +14,6 @@ using Avalonia.Media;
 using Avalonia.Threading;
 using System;
 using System.Threading.Tasks;
-using ValsaRo.Core;
 using ZentaLix.Controls;
 using ZentaLix.Services;
 
