@@ -325,38 +325,6 @@ namespace ZentaLix.Views
             catch (Exception ex) { return (new(), ex.Message); }
         }
 
-        private async Task ApplyExcelResultAsync(List<Dictionary<string, string>> rows, string? error)
-        {
-            if (error == null)
-            {
-                _data = rows;
-                // The starting row is whichever index XlsxReader.ExactTimeRowIndex picks from the
-                // new rows, not always the first.
-                _currentIndex = XlsxReader.ExactTimeRowIndex(_data);
-                if (_data.Count > 0)
-                {
-                    DisplayCurrentRow();
-                    XlsxPrev.IsEnabled = ButtonXlsxTitle.IsEnabled = true;
-                    XlsxNext.IsEnabled = ButtonPublish.IsEnabled = true;
-                }
-                else
-                {
-                    LabelExcelTitle.Text = "";
-                    // An empty sheet clears the title and disables row navigation and publishing.
-                    XlsxPrev.IsEnabled = XlsxNext.IsEnabled = ButtonXlsxTitle.IsEnabled = ButtonPublish.IsEnabled = false;
-                }
-                AdjustWindowForExcel();
-            }
-            else
-            {
-                // On a read error the old rows are dropped as well, so navigation cannot show rows
-                // from the previous file.
-                _data = new List<Dictionary<string, string>>();
-                LabelExcelTitle.Text = "";
-                XlsxPrev.IsEnabled = XlsxNext.IsEnabled = ButtonXlsxTitle.IsEnabled = ButtonPublish.IsEnabled = false;
-            }
-        }
-
         private async Task LoadExcelDataAsync(string filePath)
         {
             // The file is read on a thread-pool thread; awaiting returns to the caller's context
@@ -378,17 +346,6 @@ namespace ZentaLix.Views
                 TextBoxTimer.Text = start;
                 TextBoxCountdownTo.Text = start;
             }
-        }
-
-        private async void LabelExcelTitle_Click(object? sender, PointerPressedEventArgs e)
-        {
-            if (_data == null || _data.Count == 0)
-            {
-                KozosFunkciok.MessageBox_hiba(this, Loc.T("Eh, where is the XLSX file?")); return;
-            }
-            // AssignEventXlsx is reached only when rows are loaded; otherwise the user gets an
-            // error box.
-            AssignEventXlsx("Start");
         }
 
         /// <summary>Ideiglenes tooltip, amely ms ezredmasodperc utan visszaall az eredeti tartalomra.</summary>
@@ -446,11 +403,11 @@ namespace ZentaLix.Views
                 return;
             }
             // After a pause _remainingTime is kept as it was; only a fresh start parses the
-            // display text again.
+            // Timer field again.
             if (!_timerPauseStatus)
             {
-                var (ok, dt, _) = InputParser.TryParseTime(TextboxDisplayTimer.Text);
-                if (!ok) { KozosFunkciok.MessageBox_hiba(this, Loc.T("Invalid time.")); return; }
+                var (ok, dt, _) = InputParser.TryParseTime(TextBoxTimer.Text);
+                if (!ok) { KozosFunkciok.MessageBox_hiba(this, Loc.T("Invalid time.")); StopTimerVisual(); return; }
                 // The parsed time of day becomes a duration by subtracting today's midnight, e.g.
                 // "00:05:00" gives five minutes.
                 _remainingTime = dt - DateTime.Today;
@@ -478,14 +435,15 @@ namespace ZentaLix.Views
         {
             if (string.IsNullOrEmpty(TextBoxCountdownTo.Text) || TextBoxCountdownTo.Text == "Hiba!")
             {
-                KozosFunkciok.MessageBox_hiba(this, Loc.T("Invalid time.")); return;
+                KozosFunkciok.MessageBox_hiba(this, Loc.T("Invalid time.")); StopTimerVisual(); return;
             }
             var (ok, dt, err) = InputParser.TryParseTime(TextBoxCountdownTo.Text);
-            if (!ok) { KozosFunkciok.MessageBox_hiba(this, err!); return; }
+            if (!ok) { KozosFunkciok.MessageBox_hiba(this, err!); StopTimerVisual(); return; }
 
             // The remaining time is measured from the current moment to the parsed clock time.
             TimeSpan remaining = dt - DateTime.Now;
-            if (remaining.Days < 0) remaining = remaining.Add(TimeSpan.FromDays(1));
+            // A time already past today counts down to that time tomorrow.
+            if (remaining.TotalSeconds < 0) remaining = remaining.Add(TimeSpan.FromDays(1));
 
             // The countdown starts only if CountdownToTimeoutMisszioBeleegyezesAsync returns true;
             // otherwise the controls are reset through StopTimerVisual.
@@ -641,13 +599,13 @@ namespace ZentaLix.Views
             e.Handled = true;
             // Adjusts the timer field text instead of the live value; an unparsable field beeps
             // and stays as it is.
-            AdjustTimerField(WheelIncrement(e.KeyModifiers), WheelDelta(e) > 0, beepOnError: true);
+            AdjustTimerTime(WheelIncrement(e.KeyModifiers), WheelDelta(e) > 0, beepOnError: true);
         }
 
         private void TextBoxCountdownTo_MouseWheel(object? sender, PointerWheelEventArgs e)
         {
             e.Handled = true;
-            AdjustCountdownToField(WheelIncrement(e.KeyModifiers), WheelDelta(e) > 0, beepOnError: true);
+            AdjustCountdownToTime(WheelIncrement(e.KeyModifiers), WheelDelta(e) > 0, beepOnError: true);
         }
 
         private async void AdjustTimerField(TimeSpan increment, bool up, bool beepOnError = false)
@@ -713,7 +671,7 @@ namespace ZentaLix.Views
 
         private void XlsxNext_Click(object? sender, RoutedEventArgs e)
         {
-            if (_currentIndex < _data.Count - 1)
+            if (_currentIndex < (_data?.Count ?? 0) - 1)
             {
                 _currentIndex++;
                 DisplayCurrentRow();

@@ -314,46 +314,46 @@ public partial class MainWindow : Window
     void ButtonMessageHide_Click(object? sender, RoutedEventArgs e) => HideMessage();
 
     /// <summary>
-    /// These six buttons change the timer value by one hour, minute or second. Every call passes
-    /// backwards: false.
+    /// These six buttons change the timer value by one hour, minute or second; a bad field gives a
+    /// message.
     /// </summary>
     void ButtonHHInc_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromHours(1), add: true, backwards: false);
+        AdjustTimerTime(TimeSpan.FromHours(1), up: true, beepOnError: false);
 
     void ButtonHHDec_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromHours(1), add: false, backwards: false);
+        AdjustTimerTime(TimeSpan.FromHours(1), up: false, beepOnError: false);
 
     void ButtonMMInc_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromMinutes(1), add: true, backwards: false);
+        AdjustTimerTime(TimeSpan.FromMinutes(1), up: true, beepOnError: false);
 
     void ButtonMMDec_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromMinutes(1), add: false, backwards: false);
+        AdjustTimerTime(TimeSpan.FromMinutes(1), up: false, beepOnError: false);
 
     void ButtonSSInc_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromSeconds(1), add: true, backwards: false);
+        AdjustTimerTime(TimeSpan.FromSeconds(1), up: true, beepOnError: false);
 
     void ButtonSSDec_Click(object? sender, RoutedEventArgs e) =>
-        AdjustTimerField(TimeSpan.FromSeconds(1), add: false, backwards: false);
+        AdjustTimerTime(TimeSpan.FromSeconds(1), up: false, beepOnError: false);
 
     /// <summary>
-    /// The buttons ending in 2 change the countdown-to target time through AdjustCountdownToField
+    /// The buttons ending in 2 change the countdown-to target time through AdjustCountdownToTime
     /// instead.
     /// </summary>
     void ButtonHHInc2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromHours(1), add: true, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromHours(1), up: true, beepOnError: false);
 
     void ButtonHHDec2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromHours(1), add: false, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromHours(1), up: false, beepOnError: false);
 
     void ButtonMMInc2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromMinutes(1), add: true, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromMinutes(1), up: true, beepOnError: false);
 
     void ButtonMMDec2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromMinutes(1), add: false, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromMinutes(1), up: false, beepOnError: false);
 
     void ButtonSSInc2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromSeconds(1), add: true, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromSeconds(1), up: true, beepOnError: false);
 
     void ButtonSSDec2_Click(object? sender, RoutedEventArgs e) =>
-        AdjustCountdownToField(TimeSpan.FromSeconds(1), add: false, backwards: false);
+        AdjustCountdownToTime(TimeSpan.FromSeconds(1), up: false, beepOnError: false);
 }

@@ -32,7 +32,7 @@ namespace ZentaLix.Views
         /// <summary>
         /// Parses the Countdown-to field, moves it up or down by the increment through
         /// ApplyIncrement, and writes it back through FormatTime. When beepOnError is true, a parse
-        /// failure shows no dialog and the field is left unchanged.
+        /// failure beeps instead of showing a dialog, and the field is left unchanged.
         /// </summary>
         private async void AdjustCountdownToTime(TimeSpan increment, bool up, bool beepOnError)
         {
@@ -48,6 +48,8 @@ namespace ZentaLix.Views
             {
                 if (!beepOnError)
                    await MessageDialog.ShowAsync(this, Loc.T("Incorrect time format in Countdown to."), "Message"); // Show error message
+                else
+                    Beep();
             }
             // Restarts only if this mode is selected and _startTimerRun is still set. It uses the
             // time-of-day start, StartTimerFromDailyTime, not StartTimer.
@@ -70,6 +72,8 @@ namespace ZentaLix.Views
             {
                 if (!beepOnError)
                     await MessageDialog.ShowAsync(this, Loc.T("Incorrect time format in Timer."), "Message"); // Show error message
+                else
+                    Beep();
             }
             // Restarts through StartTimer, under the same two conditions as the countdown variant.
             if (isChecked && _startTimerRun) StartTimer();
@@ -124,19 +128,6 @@ namespace ZentaLix.Views
                     }
                 }
             }
-        }
-
-        /// <summary>
-        /// Loads all rows from an Excel file and assigns them to _data.
-        /// </summary>
-        public async Task LoadExcelDataAsync(string filePath)
-        {
-            _data.Clear();
-            // LoadExcelRows runs on the thread pool so the UI stays responsive. It returns the
-            // rows together with an error text, and the continuation comes back to the UI thread
-            // before the UI is touched.
-            var result = await Task.Run(() => LoadExcelRows(filePath));
-            await ApplyExcelResultAsync(result.rows, result.error);
         }
 
         // ==========================
@@ -214,32 +205,6 @@ namespace ZentaLix.Views
 
                 }
             }
-        }
-
-        private async void ButtonStartTimer_Click(object? sender, RoutedEventArgs e)
-        {
-            // After a pause, the count resumes from the remaining time shown in
-            // TextboxDisplayTimer instead of the original Timer setting.
-            if (TryParseTime(_timerPauseStatus ? TextboxDisplayTimer.Text : TextBoxTimer.Text, out _remainingTime))
-            {
-                // The interval is set before Start, so the first tick already uses it.
-                SetTimerInterval(); // Set timer interval in miliseconds
-                _countdownTimer.Start();
-                ButtonStartTimer.IsEnabled = false;
-                ButtonPauseTimer.IsEnabled = true;
-                ButtonStopTimer.IsEnabled = true;
-            }
-            else
-            {
-                // Clearing _startTimerRun stops the Adjust methods from restarting a timer that
-                // never started.
-                _startTimerRun = false;
-                await MessageDialog.ShowAsync(
-                    this,
-                    Loc.T("The specified time format is invalid. Use: 00:00:00"),
-                    Loc.T("Incorrect format"));
-            }
-
         }
 
         // ==========================

@@ -34,18 +34,18 @@ public partial class MainWindow : Window
     private List<Dictionary<string, string>>? _data;
     private int _currentIndex;
     private string? _fullFilePath;
-    private readonly string _positionFile;
+    private readonly string _positionFile = Path.Combine(AppContext.BaseDirectory, "i-lastdata.json");
     private readonly TimerSettingsManager _settings;
     private bool _startTimerRun;
     private bool _timerPauseStatus;
-    private readonly DispatcherTimer _clockTimer = new DispatcherTimer();
+    private readonly DispatcherTimer _clockTimer = new DispatcherTimer { Interval = TimeSpan.FromMilliseconds(1000) };
     private readonly DispatcherTimer _countdownTimer = new DispatcherTimer();
-    private readonly DispatcherTimer _blinkTimer = new DispatcherTimer();
+    private readonly DispatcherTimer _blinkTimer = new DispatcherTimer { Interval = TimeSpan.FromMilliseconds(800) };
     /// <summary>
     /// Public so other windows can start or stop the periodic vMix check; its tick runs the HTTP
     /// status request.
     /// </summary>
-    public readonly DispatcherTimer VMixCheckTimer = new DispatcherTimer();
+    public readonly DispatcherTimer VMixCheckTimer = new DispatcherTimer { Interval = TimeSpan.FromMilliseconds(2000) };
     private DisplayWindow? _kijelzoForm;
     private SettingsWindow? _settingsForm;
     /// <summary>
@@ -64,15 +64,9 @@ public partial class MainWindow : Window
     private bool _vMixEnableToggle;
     private string? _messageText;
     private bool _messageVisible;
-    public readonly DispatcherTimer TitlerCheckTimer = new DispatcherTimer();
+    public readonly DispatcherTimer TitlerCheckTimer = new DispatcherTimer { Interval = TimeSpan.FromMilliseconds(2000) };
     private string? _titlerIPandPort;
     private bool _titlerStatus;
-
-    // --- Titler állapot ---
-    public bool TitlerMmss_aktiv { get; set; }
-    public string TitlerTemplate_adat { get; set; }
-    public string TitlerTextBlock_adat { get; set; }
-    public string TitlerKey_adat { get; set; }
 
     // A vMix HTTP-kérésekhez használt "IP:port" — a Beállításokból módosítható
     public string VMixIPandPort => _vMixIPandPort;
@@ -132,7 +126,7 @@ public partial class MainWindow : Window
 
     public MainWindow()
     {
-        InitializeComponent();
+        InitializeLayout();
 
         // The default settings file must exist before the manager is built, because the manager
         // reads from that path.
@@ -199,20 +193,20 @@ public partial class MainWindow : Window
         XlsxPrev.Click += XlsxPrev_Click;
         XlsxNext.Click += XlsxNext_Click;
 
-        ButtonHHInc.Click += (_, _) => AdjustTimerField(TimeSpan.FromHours(1), increment: true);
-        ButtonHHDec.Click += (_, _) => AdjustTimerField(TimeSpan.FromHours(1), increment: false);
-        ButtonMMInc.Click += (_, _) => AdjustTimerField(TimeSpan.FromMinutes(1), increment: true);
-        ButtonMMDec.Click += (_, _) => AdjustTimerField(TimeSpan.FromMinutes(1), increment: false);
-        ButtonSSInc.Click += (_, _) => AdjustTimerField(TimeSpan.FromSeconds(1), increment: true);
-        ButtonSSDec.Click += (_, _) => AdjustTimerField(TimeSpan.FromSeconds(1), increment: false);
+        ButtonHHInc.Click += (_, _) => AdjustTimerTime(TimeSpan.FromHours(1), up: true, beepOnError: false);
+        ButtonHHDec.Click += (_, _) => AdjustTimerTime(TimeSpan.FromHours(1), up: false, beepOnError: false);
+        ButtonMMInc.Click += (_, _) => AdjustTimerTime(TimeSpan.FromMinutes(1), up: true, beepOnError: false);
+        ButtonMMDec.Click += (_, _) => AdjustTimerTime(TimeSpan.FromMinutes(1), up: false, beepOnError: false);
+        ButtonSSInc.Click += (_, _) => AdjustTimerTime(TimeSpan.FromSeconds(1), up: true, beepOnError: false);
+        ButtonSSDec.Click += (_, _) => AdjustTimerTime(TimeSpan.FromSeconds(1), up: false, beepOnError: false);
 
         // This second button set changes the "countdown to" target time, not the timer duration.
-        ButtonHHInc2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromHours(1), increment: true);
-        ButtonHHDec2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromHours(1), increment: false);
-        ButtonMMInc2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromMinutes(1), increment: true);
-        ButtonMMDec2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromMinutes(1), increment: false);
-        ButtonSSInc2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromSeconds(1), increment: true);
-        ButtonSSDec2.Click += (_, _) => AdjustCountdownToField(TimeSpan.FromSeconds(1), increment: false);
+        ButtonHHInc2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromHours(1), up: true, beepOnError: false);
+        ButtonHHDec2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromHours(1), up: false, beepOnError: false);
+        ButtonMMInc2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromMinutes(1), up: true, beepOnError: false);
+        ButtonMMDec2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromMinutes(1), up: false, beepOnError: false);
+        ButtonSSInc2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromSeconds(1), up: true, beepOnError: false);
+        ButtonSSDec2.Click += (_, _) => AdjustCountdownToTime(TimeSpan.FromSeconds(1), up: false, beepOnError: false);
 
         RadioButtonTimer.IsCheckedChanged += RadioButtonTimer_CheckedChanged;
         RadioButtonStopper.IsCheckedChanged += RadioButtonStopper_CheckedChanged;
@@ -228,9 +222,9 @@ public partial class MainWindow : Window
         BorderExcelTitle.AddHandler(InputElement.PointerWheelChangedEvent,
             new EventHandler<PointerWheelEventArgs>(LabelExcelTitle_MouseWheel), RoutingStrategies.Tunnel);
 
-        BorderExcelTitle.PointerPressed += LabelExcelTitle_Click;
-        BorderIP.PointerPressed += IPlabel_Click;
-        BorderTitlerIP.PointerPressed += TitlerIPlabel_Click;
+        BorderExcelTitle.PointerPressed += BorderExcelTitle_PointerPressed;
+        BorderIP.PointerPressed += BorderIP_PointerPressed;
+        BorderTitlerIP.PointerPressed += BorderTitlerIP_PointerPressed;
 
         // Globális billentyű- és egérgombkezelés (Tunnel fázis)
         AddHandler(InputElement.KeyDownEvent, new EventHandler<KeyEventArgs>(Billentyulenyomas), RoutingStrategies.Tunnel);

@@ -89,8 +89,10 @@ public partial class SettingsWindow : Window
         // form.
         if (cleaned.Length > 0 && !IsValidAddress(cleaned))
         {
-            await MessageDialog.ShowAsync(this, Loc.T("Invalid VU Titler address. Use for example: 192.168.1.10 or 192.168.1.10:5005"), Loc.T("Error"));
+            // The saved address comes back before the message opens: the box loses focus to the
+            // message, and its LostFocus handler then finds nothing changed.
             TextBoxTitlerAddress.Text = _settings.TitlerAddress;
+            await MessageDialog.ShowAsync(this, Loc.T("Invalid VU Titler address. Use for example: 192.168.1.10 or 192.168.1.10:5005"), Loc.T("Error"));
             return;
         }
 
@@ -116,8 +118,8 @@ public partial class SettingsWindow : Window
 
         if (cleaned.Length > 0 && !IsValidAddress(cleaned))
         {
-            await MessageDialog.ShowAsync(this, Loc.T("Invalid vMix address. Use for example: 192.168.1.10 or 192.168.1.10:8088"), Loc.T("Error"));
             TextBoxVmixIp.Text = _settings.VmixManualAddress;
+            await MessageDialog.ShowAsync(this, Loc.T("Invalid vMix address. Use for example: 192.168.1.10 or 192.168.1.10:8088"), Loc.T("Error"));
             return;
         }
 

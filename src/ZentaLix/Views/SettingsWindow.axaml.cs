@@ -8,6 +8,7 @@
  * while _loading is set, so stored choices survive the refill.
  */
 using System;
+using System.Linq;
 using System.Net.Http;
 using System.Text.Json;
 using Avalonia.Controls;
@@ -474,22 +475,408 @@ public partial class SettingsWindow : Window
     }
 
     /// <summary>
-    /// Sends the named action for the current project. A non-success status is ignored silently,
-    /// and only an exception shows the message box.
+    /// Shows or hides the chosen cue through ApplyH2rCueAction, which posts to the graphic as the
+    /// Visual Basic program does; failures are ignored there.
     /// </summary>
-    private async Task H2RShowHideAsync(string action)
+    private Task H2RShowHideAsync(string action) => ApplyH2rCueAction(action);
+
+    /// <summary>
+    /// H2R Graphics has no address setting (it is always localhost:4001), so checking it means
+    /// asking it for its projects again. As on opening, the lists are refilled with _loading set
+    /// and the chosen project, cue and field are put back; an unreachable H2R changes nothing.
+    /// </summary>
+    private async Task ValidateH2RIpAsync()
     {
+        string? json = await FetchH2RProjectsAsync();
+        _loading = true;
+        FillH2RProjects(json);
+        H2Ratvetel();
+        _loading = false;
+    }
+
+    // ------------------------------------------------------------------ vMix panel
+    /// <summary>
+    /// Fills the input list with the title inputs of the vMix API at the current address and
+    /// selects the saved input (the first one when none is saved). A failed request, an empty list
+    /// or a saved input that is gone shows its text in the status line.
+    /// </summary>
+    private async Task LoadVmixInputsAsync()
+    {
+        string address = _mainForm.VMixIPandPort;
+        string status = "";
         try
         {
-            using var req = new HttpRequestMessage(HttpMethod.Get, $"http://localhost:4001/api/projects/{H2RprojektId}/actions/{action}");
-            using HttpResponseMessage resp = await Services.HttpClients.H2RAction.SendAsync(req);
-            if (!resp.IsSuccessStatusCode)
-                return;
+            _vmixInputs = await VmixApi.GetTitleInputsAsync(address);
         }
-        catch (System.Exception)
+        catch (Exception)
         {
-            MessageBox.Show(Loc.T("Communication error."), Loc.T("Expected: web server is not running"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+            _vmixInputs = new();
+            status = "vMix is not available at {0}";
         }
+
+        VmixInputComboBox.Items.Clear();
+        foreach (VmixTitleInput input in _vmixInputs)
+            VmixInputComboBox.Items.Add(input);
+
+        string saved = _mainForm.VmixInput_adat ?? "";
+        VmixTitleInput? match = _vmixInputs.Find(i => i.Title == saved);
+        if (status.Length == 0 && _vmixInputs.Count == 0)
+            status = "No title input found in vMix";
+        else if (status.Length == 0 && match == null && saved.Length > 0)
+            status = "The saved input \"{0}\" is not found in vMix";
+        VmixInputComboBox.SelectedItem = match ?? (saved.Length == 0 && _vmixInputs.Count > 0 ? _vmixInputs[0] : null);
+        ShowVmixStatus(status, status.StartsWith("vMix") ? address : saved);
+    }
+
+    private void VmixInputComboBox_SelectionChanged(object? sender, SelectionChangedEventArgs e)
+    {
+        TextBlockComboBox.Items.Clear();
+        if (VmixInputComboBox.SelectedItem is not VmixTitleInput input)
+            return;
+
+        foreach (string name in input.TextNames)
+            TextBlockComboBox.Items.Add(name);
+        if (!_loading)
+        {
+            // The title is what SetText names as Input on every tick.
+            _settings.VmixInputTitle = input.Title;
+            _settings.Save();
+            _mainForm.VmixInput_adat = input.Title;
+        }
+        // The saved field is kept when this input has it, otherwise its first field is taken.
+        string saved = _mainForm.SelectedTextBlock_adat ?? "";
+        TextBlockComboBox.SelectedItem = input.TextNames.Contains(saved) ? saved : input.TextNames[0];
+    }
+
+    private void TextBlockComboBox_SelectionChanged(object? sender, SelectionChangedEventArgs e)
+    {
+        if (_loading || TextBlockComboBox.SelectedItem is not string name)
+            return;
+
+        _settings.SelectedTextBlock = name;
+        _settings.Save();
+        _mainForm.SelectedTextBlock_adat = name;
+    }
+
+    /// <summary>
+    /// The format is kept with its value, so OnLanguageChanged can show it again in the new
+    /// language; an empty format hides the line.
+    /// </summary>
+    private void ShowVmixStatus(string format, object? arg)
+    {
+        _vmixStatusFormat = format;
+        _vmixStatusArg = arg;
+        LabelVmixStatus.Text = format.Length == 0 ? "" : Loc.F(format, arg);
+        LabelVmixStatus.IsVisible = format.Length > 0;
+    }
+
+    // ------------------------------------------------------------------ VU Titler panel
+    /// <summary>
+    /// Fills the template list with the templates that hold a text block (read from /json) and
+    /// selects the saved one, as LoadVmixInputsAsync does for vMix.
+    /// </summary>
+    private async Task LoadTitlerTemplatesAsync()
+    {
+        string address = _mainForm.TitlerIPandPort;
+        string status = "";
+        System.Collections.Generic.List<TitlerTemplate> templates;
+        try
+        {
+            templates = await TitlerApi.GetTemplatesAsync(address);
+        }
+        catch (Exception)
+        {
+            templates = new();
+            status = "VU Titler is not available at {0}";
+        }
+
+        TitlerTemplateComboBox.Items.Clear();
+        foreach (TitlerTemplate template in templates)
+            TitlerTemplateComboBox.Items.Add(template);
+
+        string saved = _mainForm.TitlerTemplate_adat ?? "";
+        TitlerTemplate? match = templates.Find(t => t.Name == saved);
+        if (status.Length == 0 && templates.Count == 0)
+            status = "No loaded template with a text block found in VU Titler";
+        else if (status.Length == 0 && match == null && saved.Length > 0)
+            status = "The saved template \"{0}\" is not loaded in VU Titler";
+        TitlerTemplateComboBox.SelectedItem = match ?? (saved.Length == 0 && templates.Count > 0 ? templates[0] : null);
+        ShowTitlerStatus(status, status.StartsWith("VU") ? address : saved);
+    }
+
+    private void TitlerTemplateComboBox_SelectionChanged(object? sender, SelectionChangedEventArgs e)
+    {
+        TitlerTextBlockComboBox.Items.Clear();
+        if (TitlerTemplateComboBox.SelectedItem is not TitlerTemplate template)
+            return;
+
+        foreach (string block in template.TextBlocks)
+            TitlerTextBlockComboBox.Items.Add(block);
+        if (!_loading)
+        {
+            _settings.TitlerTemplate = template.Name;
+            _settings.Save();
+            _mainForm.TitlerTemplate_adat = template.Name;
+        }
+        string saved = _mainForm.TitlerTextBlock_adat ?? "";
+        TitlerTextBlockComboBox.SelectedItem = template.TextBlocks.Contains(saved) ? saved : template.TextBlocks[0];
+    }
+
+    private void TitlerTextBlockComboBox_SelectionChanged(object? sender, SelectionChangedEventArgs e)
+    {
+        if (_loading || TitlerTextBlockComboBox.SelectedItem is not string block)
+            return;
+
+        _settings.TitlerTextBlock = block;
+        _settings.Save();
+        _mainForm.TitlerTextBlock_adat = block;
+    }
+
+    private void ShowTitlerStatus(string format, object? arg)
+    {
+        _titlerStatusFormat = format;
+        _titlerStatusArg = arg;
+        LabelTitlerStatus.Text = format.Length == 0 ? "" : Loc.F(format, arg);
+        LabelTitlerStatus.IsVisible = format.Length > 0;
+    }
+
+    /// <summary>
+    /// The key goes with every settext call; unchanged text saves nothing.
+    /// </summary>
+    private void ApplyTitlerKey()
+    {
+        string key = (TextBoxTitlerKey.Text ?? "").Trim();
+        if (key == _settings.TitlerKey)
+            return;
+
+        _settings.TitlerKey = key;
+        _settings.Save();
+        _mainForm.TitlerKey_adat = key;
+    }
+
+    private void ToggleTitlerEnable_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        _settings.TitlerEnable = ToggleTitlerEnable.IsChecked;
+        _settings.Save();
+        // Shows the status row on the main window and starts (or stops) its periodic check.
+        _mainForm.SetTitlerEnabled(ToggleTitlerEnable.IsChecked);
+    }
+
+    private void ToggleTitlerMmss_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        _settings.TitlerMmss = ToggleTitlerMmss.IsChecked;
+        _settings.Save();
+        _mainForm.TitlerMmss_aktiv = ToggleTitlerMmss.IsChecked;
+    }
+
+    /// <summary>
+    /// host[:port]: an IPv4 address or a host name, and a port of 1..65535. A host of digits and
+    /// dots only must be a whole IPv4 address, so "192.168.1" and "300.1.1.1" are refused.
+    /// </summary>
+    private static bool IsValidAddress(string address)
+    {
+        string host = address;
+        int colon = address.LastIndexOf(':');
+        if (colon >= 0)
+        {
+            if (!int.TryParse(address[(colon + 1)..], System.Globalization.NumberStyles.None, System.Globalization.CultureInfo.InvariantCulture, out int port) || port < 1 || port > 65535)
+                return false;
+            host = address[..colon];
+        }
+
+        if (host.Length > 0 && host.All(c => char.IsAsciiDigit(c) || c == '.'))
+            return host.Split('.').Length == 4 && System.Net.IPAddress.TryParse(host, out _);
+        return Uri.CheckHostName(host) == UriHostNameType.Dns;
+    }
+
+    // ------------------------------------------------------------------ timer panel
+    /// <summary>
+    /// Public, because the main window turns centring off when the timer is dragged: the toggle
+    /// follows without its handler saving again.
+    /// </summary>
+    public void SetAlignCentreToggleSilently(bool value)
+    {
+        ToggleTimerCentre.CheckedChanged -= ToggleTimerCentre_CheckedChanged;
+        ToggleTimerCentre.IsChecked = value;
+        ToggleTimerCentre.CheckedChanged += ToggleTimerCentre_CheckedChanged;
+    }
+
+    private void ToggleTimerCentre_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        _settings.AlignCentre = ToggleTimerCentre.IsChecked;
+        _settings.Save();
+        _mainForm.AlignCentre_aktiv = ToggleTimerCentre.IsChecked;
+        _mainForm.FrissitKijelzoFormot();
+    }
+
+    private void ToggleFlashesTimer_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        _settings.TimerFlashes = ToggleFlashesTimer.IsChecked;
+        _settings.Save();
+        _mainForm.TimerFlashes_aktiv = ToggleFlashesTimer.IsChecked;
+    }
+
+    /// <summary>
+    /// Not held back by _loading, as in the Visual Basic program: restoring a running refresh
+    /// only calls the start, which returns at once.
+    /// </summary>
+    private void ToggleBackgroundRefresh_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (ToggleBackgroundRefresh.IsChecked)
+            _ = _mainForm.StartBackgroundImageUpdaterAsync();
+        else
+            _mainForm.StopBackgroundImageUpdater();
+    }
+
+    /// <summary>
+    /// On starts the main window's periodic vMix check and shows its status row; off stops it and
+    /// turns the indicator red with "x".
+    /// </summary>
+    private void ToggleVmixEnable_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        if (ToggleVmixEnable.IsChecked)
+        {
+            _mainForm.VMixCheckTimer.Start();
+        }
+        else
+        {
+            _mainForm.VMixCheckTimer.Stop();
+            _mainForm.SetVmixIndicator(false);
+        }
+
+        _settings.VMixEnableToggle = ToggleVmixEnable.IsChecked;
+        _settings.Save();
+        _mainForm.VMixEnableToggle_aktiv = ToggleVmixEnable.IsChecked;
+    }
+
+    private void ToggleVmixMmss_CheckedChanged(object? sender, EventArgs e)
+    {
+        if (_loading)
+            return;
+
+        _settings.MmssToggle = ToggleVmixMmss.IsChecked;
+        _settings.Save();
+        _mainForm.MmssToggle_aktiv = ToggleVmixMmss.IsChecked;
+    }
+
+    /// <summary>
+    /// Scrolling steps the speed by 0.1, or by 10 with Shift; text that does not parse counts as
+    /// 100.
+    /// </summary>
+    private void TextBoxTimerSpeed_MouseWheel(object? sender, PointerWheelEventArgs e)
+    {
+        if (!TryParseDouble(TextBoxTimerSpeed.Text ?? "", out double currentValue))
+            currentValue = 100;
+
+        double step = e.KeyModifiers.HasFlag(KeyModifiers.Shift) ? 10 : 0.1;
+        double direction = e.Delta.Y != 0 ? e.Delta.Y : e.Delta.X;
+        if (direction > 0)
+            currentValue += step;
+        else if (direction < 0)
+            currentValue -= step;
+
+        ApplyTimerSpeed(currentValue);
+        e.Handled = true;
+    }
+
+    /// <summary>
+    /// Keeps the speed within 50..200 % and hands it to the running timer at once.
+    /// </summary>
+    private void ApplyTimerSpeed(double speed)
+    {
+        double clamped = Math.Max(50, Math.Min(200, speed));
+        TextBoxTimerSpeed.Text = clamped.ToString("0.0", System.Globalization.CultureInfo.InvariantCulture);
+        TextBoxTimerSpeed.CaretIndex = TextBoxTimerSpeed.Text.Length;
+
+        _mainForm.TimerSpeed_adat = clamped;
+        _mainForm.SetTimerInterval();
+    }
+
+    private void DigitsOnly_TextInput(object? sender, TextInputEventArgs e)
+    {
+        // One character that is not a digit rejects the whole input chunk.
+        if (!string.IsNullOrEmpty(e.Text) && !e.Text.All(char.IsAsciiDigit))
+            e.Handled = true;
+    }
+
+    private void NumFontSize_PointerWheel(object? sender, PointerWheelEventArgs e) => StepNumeric(NumFontSize, e);
+
+    private void NumMessageFontSize_PointerWheel(object? sender, PointerWheelEventArgs e) => StepNumeric(NumMessageFontSize, e);
+
+    /// <summary>
+    /// One notch steps by 1, Ctrl by 5 and Shift by 10, within the control's limits; setting the
+    /// value runs its ValueChanged handler, which saves.
+    /// </summary>
+    private static void StepNumeric(NumericUpDown num, PointerWheelEventArgs e)
+    {
+        decimal step = e.KeyModifiers.HasFlag(KeyModifiers.Shift) ? 10 : e.KeyModifiers.HasFlag(KeyModifiers.Control) ? 5 : 1;
+        double direction = e.Delta.Y != 0 ? e.Delta.Y : e.Delta.X;
+        e.Handled = true;
+        if (direction == 0)
+            return;
+
+        decimal value = (num.Value ?? num.Minimum) + (direction > 0 ? step : -step);
+        num.Value = Math.Max(num.Minimum, Math.Min(num.Maximum, value));
+    }
+
+    // ------------------------------------------------------------------ message panel
+    /// <summary>
+    /// Saves the message font, size and flashing; the colours are set by their own buttons before
+    /// they call this. The open display takes the new look at once.
+    /// </summary>
+    private void SaveMessageSettings()
+    {
+        // The message controls raise their handlers while InitMessageSettings fills them, and
+        // saving then would store half-restored values.
+        if (_loading || _settings == null || _mainForm == null)
+            return;
+
+        if (CmbMessageFontFamily.SelectedItem is string family)
+            _settings.MessageFontFamily = family;
+        _settings.MessageFontSize = (int)(NumMessageFontSize.Value ?? 60);
+        _settings.MessageFlashMode = Math.Max(0, CmbMessageFlash.SelectedIndex);
+        _settings.Save();
+        _mainForm.FrissitKijelzoFormot();
+    }
+
+    private async void BtnMessageColor_Click(object? sender, RoutedEventArgs e)
+    {
+        var picked = await ColorPickerDialog.PickAsync(this, _settings.MessageFontColor);
+        if (picked == null)
+            return;
+
+        BtnMessageColor.Background = new Avalonia.Media.SolidColorBrush(picked.Value);
+        _settings.MessageFontColor = picked.Value;
+        SaveMessageSettings();
+    }
+
+    /// <summary>
+    /// The bar colour keeps its alpha, so the bar can be see-through.
+    /// </summary>
+    private async void BtnMessageBackColor_Click(object? sender, RoutedEventArgs e)
+    {
+        var picked = await ColorPickerDialog.PickAsync(this, _settings.MessageBackColor, allowAlpha: true);
+        if (picked == null)
+            return;
+
+        BtnMessageBackColor.Background = new Avalonia.Media.SolidColorBrush(picked.Value);
+        _settings.MessageBackColor = picked.Value;
+        SaveMessageSettings();
     }
 
     private void CmbMessageFontFamily_Changed(object? sender, SelectionChangedEventArgs e)

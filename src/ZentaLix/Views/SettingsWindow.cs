@@ -9,6 +9,7 @@
  */
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Avalonia;
 using Avalonia.Controls;
 using Avalonia.Interactivity;
@@ -123,7 +124,7 @@ namespace ZentaLix.Views
 
             TextBoxTimerSpeed.AddHandler(PointerWheelChangedEvent, TextBoxTimerSpeed_MouseWheel, RoutingStrategies.Tunnel);
             TextBoxTimerSpeed.AddHandler(TextInputEvent, DecimalOnly_TextInput, RoutingStrategies.Tunnel);
-            TextBoxTimerSpeed.AddHandler(KeyDownEvent, TextBoxTimerSpeed_KeyDown, RoutingStrategies.Tunnel);
+            TextBoxTimerSpeed.AddHandler(KeyDownEvent, TimerSpeed_KeyDown, RoutingStrategies.Tunnel);
 
             ToggleBackgroundRefresh.CheckedChanged += ToggleBackgroundRefresh_CheckedChanged;
             ToggleTimerCentre.CheckedChanged += ToggleTimerCentre_CheckedChanged;
@@ -154,6 +155,20 @@ namespace ZentaLix.Views
             // An empty address is passed on purpose when the auto button is clicked, and the text
             // box is cleared to match.
             ButtonVmixIpAuto.Click += async (_, _) => { TextBoxVmixIp.Text = ""; await ApplyVmixAddressAsync(""); };
+
+            // VU Titler: toggles, address, key and the template and text block dropdowns
+            ToggleTitlerEnable.CheckedChanged += ToggleTitlerEnable_CheckedChanged;
+            ToggleTitlerMmss.CheckedChanged += ToggleTitlerMmss_CheckedChanged;
+            BindLabelToToggle(LabelTitler, ToggleTitlerEnable);
+            BindLabelToToggle(LabelTitlerMmss, ToggleTitlerMmss);
+            TextBoxTitlerAddress.AddHandler(KeyDownEvent, async (_, e) => { if (e.Key == Avalonia.Input.Key.Enter) { e.Handled = true; await ApplyTitlerAddressAsync(TextBoxTitlerAddress.Text ?? ""); } }, RoutingStrategies.Tunnel);
+            TextBoxTitlerAddress.LostFocus += async (_, _) => await ApplyTitlerAddressAsync(TextBoxTitlerAddress.Text ?? "");
+            ButtonTitlerIpAuto.Click += async (_, _) => { TextBoxTitlerAddress.Text = ""; await ApplyTitlerAddressAsync(""); };
+            TextBoxTitlerKey.AddHandler(KeyDownEvent, (_, e) => { if (e.Key == Avalonia.Input.Key.Enter) { e.Handled = true; ApplyTitlerKey(); } }, RoutingStrategies.Tunnel);
+            TextBoxTitlerKey.LostFocus += (_, _) => ApplyTitlerKey();
+            TitlerTemplateComboBox.SelectionChanged += TitlerTemplateComboBox_SelectionChanged;
+            TitlerTextBlockComboBox.SelectionChanged += TitlerTextBlockComboBox_SelectionChanged;
+            ButtonTitlerRefresh.Click += async (_, _) => await LoadTitlerTemplatesAsync();
 
             // Input dropdown
             VmixInputComboBox.SelectionChanged += VmixInputComboBox_SelectionChanged;
@@ -201,6 +216,92 @@ namespace ZentaLix.Views
                 toggle.IsChecked = !toggle.IsChecked;
                 e.Handled = true;
             };
+        }
+
+        private void InitTimerSettings()
+        {
+            foreach (string name in FontNames())
+                CmbFontFamily.Items.Add(name);
+            // A saved family that is not installed leaves the list without a selection, and
+            // SaveSettings then keeps the stored name.
+            CmbFontFamily.SelectedItem = _settings.FontFamily;
+            // The maximum comes first, so the size is shown within the limit of the display.
+            UpdateFontSizeMaximum();
+            NumFontSize.Value = _settings.FontSize;
+            _selectedColor = _settings.FontColor;
+            BtnColorPicker.Background = new SolidColorBrush(_selectedColor);
+            BtnPictureBoxColor.Background = new SolidColorBrush(_settings.PictureBoxBackColor);
+            BtnSelectImage.Content = string.IsNullOrEmpty(_settings.SelectedImage) ? Loc.T("Select image") : System.IO.Path.GetFileName(_settings.SelectedImage);
+            ToggleTimerCentre.IsChecked = _settings.AlignCentre;
+            ToggleFlashesTimer.IsChecked = _settings.TimerFlashes;
+        }
+
+        private void InitMessageSettings()
+        {
+            foreach (string name in FontNames())
+                CmbMessageFontFamily.Items.Add(name);
+            CmbMessageFontFamily.SelectedItem = _settings.MessageFontFamily;
+            NumMessageFontSize.Value = _settings.MessageFontSize;
+            BtnMessageColor.Background = new SolidColorBrush(_settings.MessageFontColor);
+            BtnMessageBackColor.Background = new SolidColorBrush(_settings.MessageBackColor);
+            // Only 0, 1 and 2 match the items (Off, 3 times, Continuous); any other value shows Off.
+            int flash = _settings.MessageFlashMode;
+            CmbMessageFlash.SelectedIndex = flash is < 0 or > 2 ? 0 : flash;
+        }
+
+        private static List<string> FontNames() =>
+            FontManager.Current.SystemFonts.Select(f => f.Name).Distinct().OrderBy(n => n).ToList();
+
+        /// <summary>
+        /// An empty address box shows the detected IP as its placeholder, so "Auto" visibly goes
+        /// back to it.
+        /// </summary>
+        private void InitvMixSettings()
+        {
+            TextBoxVmixIp.Text = _settings.VmixManualAddress;
+            TextBoxVmixIp.PlaceholderText = Loc.F("{0} (auto)", _mainForm.AutoIp);
+            ToggleVmixEnable.IsChecked = _mainForm.VMixEnableToggle_aktiv;
+            ToggleVmixMmss.IsChecked = _mainForm.MmssToggle_aktiv;
+        }
+
+        private void InitTitlerSettings()
+        {
+            TextBoxTitlerAddress.Text = _settings.TitlerAddress;
+            TextBoxTitlerAddress.PlaceholderText = Loc.F("{0} (auto)", _mainForm.AutoIp);
+            TextBoxTitlerKey.Text = _settings.TitlerKey;
+            ToggleTitlerEnable.IsChecked = _mainForm.TitlerEnable_aktiv;
+            ToggleTitlerMmss.IsChecked = _mainForm.TitlerMmss_aktiv;
+        }
+
+        private void InitLanguageSelector()
+        {
+            foreach (var language in Loc.Languages)
+                CmbLanguage.Items.Add(language.Name);
+            CmbLanguage.SelectedIndex = Loc.Languages.ToList().FindIndex(l => l.Code == Loc.Language);
+            // Wired after the current language is selected, so opening the window changes nothing.
+            // SetLanguage retranslates every window attached to Loc at once.
+            CmbLanguage.SelectionChanged += (_, _) =>
+            {
+                if (CmbLanguage.SelectedIndex < 0)
+                    return;
+                string code = Loc.Languages[CmbLanguage.SelectedIndex].Code;
+                _settings.Language = code;
+                _settings.Save();
+                Loc.SetLanguage(code);
+            };
+        }
+
+        /// <summary>
+        /// Runs after Loc has retranslated the window's fixed texts; the texts built with a value
+        /// (status lines, placeholders, the font size tooltip) are built again here.
+        /// </summary>
+        private void OnLanguageChanged()
+        {
+            ShowVmixStatus(_vmixStatusFormat, _vmixStatusArg);
+            ShowTitlerStatus(_titlerStatusFormat, _titlerStatusArg);
+            TextBoxVmixIp.PlaceholderText = Loc.F("{0} (auto)", _mainForm.AutoIp);
+            TextBoxTitlerAddress.PlaceholderText = Loc.F("{0} (auto)", _mainForm.AutoIp);
+            UpdateFontSizeMaximum();
         }
 
         private async void SettingsWindow_Opened(object? sender, EventArgs e)

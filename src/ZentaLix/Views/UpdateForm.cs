@@ -30,7 +30,7 @@ public partial class UpdateForm : Window
         _updateUrl = updateUrl ?? string.Empty;
         // A link equal to the fixed donation address gives the title "Donation"; any other link
         // gives "Update available".
-        string title = Loc.T(_updateUrl == "https://donation.example/support" ? "Donation" : "Update available");
+        string title = Loc.T(_updateUrl == "https://buymeacoffee.com/sample-maker" ? "Donation" : "Update available");
         Title = title;
         TitleText.Text = title;
         LblMessage.Text = version ?? string.Empty;
