@@ -56,6 +56,8 @@ Public Class GoStreamTimer
         settings = New TimerSettingsManager(Path.Combine(Application.StartupPath, "i-lastdata.json"))
         EllenorizEsNovelNumberOfRuns()
         MmssToggle_aktiv = settings.MmssToggle
+        AlignCentre_aktiv = settings.AlignCentre
+        TimerFlashes_aktiv = settings.TimerFlashes
         VMixEnableToggle_aktiv = settings.vMixEnableToggle
         GtzipPath_adat = settings.GtzipPath
         GtzipFajlnev_adat = Path.GetFileName(settings.GtzipPath)
@@ -472,7 +474,7 @@ Public Class GoStreamTimer
 
 
     Private Sub LabelExcelTitle_MouseHover(sender As Object, e As EventArgs) Handles LabelExcelTitle.MouseHover
-        tipExcelLabel.Show("Click: new Excel | Shift+Click: Reload | Wheel: Change data", LabelExcelTitle, -30, -20, 3000)
+        tipExcelLabel.Show("Click: new Excel | Ctrl+Click: Reload | Wheel: Change data", LabelExcelTitle, -30, -20, 3000)
     End Sub
 
     Private countdownTimer As New Timer()
@@ -524,7 +526,7 @@ Public Class GoStreamTimer
     End Sub
     Public Sub SetTimerInterval()
         'étírja vagy összehúzza a visszaszámolásluk idejét a % value szétírásával
-        Dim percent As Double = CInt(TimerSpeed_adat) / 100
+        Dim percent As Double = CDbl(TimerSpeed_adat) / 100
         If percent <= 0 Then percent = 0.01 ' értelmes minimum
         countdownTimer.Interval = CInt(1000 / percent)
     End Sub

@@ -113,8 +113,9 @@ Public Class UC_Togglelabel
     <Browsable(True), Category("Appearance"), Description("A felirat betűtípusa.")>
     Public Overrides Property Font As Font
         Get
-            ' Font reads and writes the inner label's font, not the base control's font.
-            Return labelDisplay.Font
+            ' Font reads and writes the inner label's font, not the base control's font. Before the
+            ' constructor has made the label (while it adds the panel), the base control's font.
+            Return If(labelDisplay?.Font, MyBase.Font)
         End Get
         Set(value As Font)
             labelDisplay.Font = value

@@ -7,7 +7,7 @@ Public Class UpdateForm
 
 
         ' The title depends on an exact string match; any other address gets the update title.
-        If _updateUrl = "https://donate.example/support" Then
+        If _updateUrl = "https://donate.example/timer" Then
             CustomTitleBar.CreateCustomTitleBar(Me, "Donation")
         Else
             ' Egyedi címsor létrehozása
