@@ -26,28 +26,25 @@ Public Class CustomTitleBar
             .ForeColor = Color.White
         }
 
-        Dim closeButton As New Button With {
-            .Name = "CloseButton",
-            .Text = "✕",
-            .Dock = DockStyle.Right,
-            .Width = 40,
-            .FlatStyle = FlatStyle.Flat,
-            .ForeColor = Color.White,
-            .TabStop = False
-        }
-        closeButton.FlatAppearance.BorderSize = 0
+        ' The close and minimise buttons differ only in name, text and what a click does.
+        Dim makeButton = Function(name As String, text As String) As Button
+                             Dim button As New Button With {
+                                 .Name = name,
+                                 .Text = text,
+                                 .Dock = DockStyle.Right,
+                                 .Width = 40,
+                                 .FlatStyle = FlatStyle.Flat,
+                                 .ForeColor = Color.White,
+                                 .TabStop = False
+                             }
+                             button.FlatAppearance.BorderSize = 0
+                             Return button
+                         End Function
+
+        Dim closeButton As Button = makeButton("CloseButton", "✕")
         AddHandler closeButton.Click, Sub(s, e) form.Close()
 
-        Dim minimizeButton As New Button With {
-            .Name = "MinimizeButton",
-            .Text = "—",
-            .Dock = DockStyle.Right,
-            .Width = 40,
-            .FlatStyle = FlatStyle.Flat,
-            .ForeColor = Color.White,
-            .TabStop = False
-        }
-        minimizeButton.FlatAppearance.BorderSize = 0
+        Dim minimizeButton As Button = makeButton("MinimizeButton", "—")
         AddHandler minimizeButton.Click, Sub(s, e) form.WindowState = FormWindowState.Minimized
 
         ' Dragging moves the form by as much as the mouse has moved from where it was pressed.
