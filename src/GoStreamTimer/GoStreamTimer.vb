@@ -661,7 +661,7 @@ Public Class GoStreamTimer
             countdownTimer.Start()
         End If
 
-        DirectCast(e, HandledMouseEventArgs).Handled = True
+        If TypeOf e Is HandledMouseEventArgs Then DirectCast(e, HandledMouseEventArgs).Handled = True
     End Sub
 
 
@@ -698,7 +698,7 @@ Public Class GoStreamTimer
             System.Media.SystemSounds.Beep.Play()
         End If
 
-        DirectCast(e, HandledMouseEventArgs).Handled = True
+        If TypeOf e Is HandledMouseEventArgs Then DirectCast(e, HandledMouseEventArgs).Handled = True
     End Sub
 
     Private Sub TextBoxCountdownTo_MouseWheel(sender As Object, e As MouseEventArgs) Handles TextBoxCountdownTo.MouseWheel
@@ -732,7 +732,7 @@ Public Class GoStreamTimer
             System.Media.SystemSounds.Beep.Play()
         End If
 
-        DirectCast(e, HandledMouseEventArgs).Handled = True
+        If TypeOf e Is HandledMouseEventArgs Then DirectCast(e, HandledMouseEventArgs).Handled = True
 
         If RadioButtonCountdownTo.Checked AndAlso StartTimerRun Then
             StartTimerFromDailyTime()

@@ -215,7 +215,7 @@ Public Class Timer_Settings
         MainForm.SetTimerInterval()
 
         ' Marking the wheel event handled keeps it from also being processed by default handling.
-        CType(e, HandledMouseEventArgs).Handled = True
+        If TypeOf e Is HandledMouseEventArgs Then CType(e, HandledMouseEventArgs).Handled = True
     End Sub
 
 
@@ -466,7 +466,7 @@ Public Class Timer_Settings
 
         MainForm.Hatterfrissites_gyakorisag_adat = newValue
 
-        CType(e, HandledMouseEventArgs).Handled = True
+        If TypeOf e Is HandledMouseEventArgs Then CType(e, HandledMouseEventArgs).Handled = True
     End Sub
 
     Private Sub TextBox_background_refresh_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TextBox_background_refresh.KeyPress

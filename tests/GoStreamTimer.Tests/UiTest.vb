@@ -76,7 +76,7 @@ Public MustInherit Class UiTest
     End Sub
 
     Protected Shared Sub Wheel(target As Control, delta As Integer)
-        Raise(target, "OnMouseWheel", New HandledMouseEventArgs(MouseButtons.None, 0, 0, 0, delta))
+        Raise(target, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, delta))
     End Sub
 
     Protected Shared Sub Mouse(target As Control, method As String, button As MouseButtons, x As Integer, y As Integer)
