@@ -250,9 +250,12 @@ public class MainWindowTests
         var w = Ui.Main("""{"vMix":{"vMixEnableToggle":true}}""");
         Ui.Click(w.KijelzoButton);
         var d = Ui.Display(w)!;
+        Ui.Click(w.ButtonHelp);
+        var manual = Ui.WaitFor<Window>(m => m.Title == "VU Timer - User Manual");
         w.VMixCheckTimer.Start();
         w.Close();
         Assert.False(d.IsVisible);
+        Assert.False(manual.IsVisible);
         Assert.False(w.VMixCheckTimer.IsEnabled);
         Assert.False(Ui.Saved.VMixEnableToggle);
     }

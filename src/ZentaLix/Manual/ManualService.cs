@@ -1,7 +1,7 @@
 /*
  * The user manual: a Markdown file beside the program, shown as plain text in a scrollable window.
- * ReadMarkdown gives the file's text or null when it cannot be read; Open shows it and gives null,
- * or the reason it could not.
+ * ReadMarkdown gives the file's text or null when it cannot be read; Open shows it, owned by the
+ * window that opened it (so it closes with that window), and gives null, or the reason it could not.
  */
 using System;
 using System.IO;
@@ -26,7 +26,7 @@ public static class ManualService
         }
     }
 
-    public static string? Open(string file, string title)
+    public static string? Open(string file, string title, Window owner)
     {
         string? text = ReadMarkdown(file);
         if (text == null)
@@ -49,7 +49,7 @@ public static class ManualService
                 }
             }
         };
-        window.Show();
+        window.Show(owner);
         return null;
     }
 }

@@ -771,7 +771,7 @@ namespace ZentaLix.Views
             if (VideoUtilities.Manual.ManualService.ReadMarkdown(manualFile) == null)
                 manualFile = "ZentaLix_User_Manual.md";  // fallback a meglevo kezikonyvre
 
-            string? error = VideoUtilities.Manual.ManualService.Open(manualFile, Loc.T("VU Timer - User Manual"));
+            string? error = VideoUtilities.Manual.ManualService.Open(manualFile, Loc.T("VU Timer - User Manual"), this);
             if (error != null)
                 await MessageDialog.ShowAsync(this, Loc.T("Cannot open the user manual.") + "\n" + error, Loc.T("Error"));
         }
