@@ -443,9 +443,11 @@ Public Class GoStreamTimer
     Private Sub DisplayCurrentRow()
         If currentIndex >= 0 AndAlso currentIndex < data.Count Then
             Dim currentRow = data(currentIndex)
-            SzalbiztosVezerloBeallitas(LabelExcelTitle, Sub(c) c.Text = currentRow("Title"))
-            SzalbiztosVezerloBeallitas(TextBoxTimer, Sub(c) c.Text = currentRow("Timer"))
-            SzalbiztosVezerloBeallitas(TextBoxCountdownTo, Sub(c) c.Text = currentRow("Timer"))
+            If currentRow.ContainsKey("Title") Then SzalbiztosVezerloBeallitas(LabelExcelTitle, Sub(c) c.Text = currentRow("Title"))
+            If currentRow.ContainsKey("Timer") Then
+                SzalbiztosVezerloBeallitas(TextBoxTimer, Sub(c) c.Text = currentRow("Timer"))
+                SzalbiztosVezerloBeallitas(TextBoxCountdownTo, Sub(c) c.Text = currentRow("Timer"))
+            End If
         End If
     End Sub
 
@@ -540,7 +542,7 @@ Public Class GoStreamTimer
                 timeUntilTarget = timeUntilTarget.Add(TimeSpan.FromDays(1))
             End If
             remainingTime = timeUntilTarget
-
+            countdownTimer.Interval = 1000
             countdownTimer.Start()
 
             ButtonStartTimer.Enabled = False
@@ -669,7 +671,7 @@ Public Class GoStreamTimer
         Dim currentTime As TimeSpan
 
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
-            PauseTimer()
+            If RadioButtonTimer.Checked Then PauseTimer()
 
             Dim increment As TimeSpan = TimeSpan.FromSeconds(1)
 
@@ -703,7 +705,7 @@ Public Class GoStreamTimer
 
     Private Sub TextBoxCountdownTo_MouseWheel(sender As Object, e As MouseEventArgs) Handles TextBoxCountdownTo.MouseWheel
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
 
@@ -749,7 +751,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonHHInc_Click(sender As Object, e As EventArgs) Handles ButtonHHInc.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -766,7 +768,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonHHDec_Click(sender As Object, e As EventArgs) Handles ButtonHHDec.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -787,7 +789,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonMMInc_Click(sender As Object, e As EventArgs) Handles ButtonMMInc.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -804,7 +806,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonMMDec_Click(sender As Object, e As EventArgs) Handles ButtonMMDec.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -826,7 +828,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonSSInc_Click(sender As Object, e As EventArgs) Handles ButtonSSInc.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -843,7 +845,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonSSDec_Click(sender As Object, e As EventArgs) Handles ButtonSSDec.Click
 
-        PauseTimer()
+        If RadioButtonTimer.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxTimer.Text, currentTime) Then
@@ -864,7 +866,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonHHInc2_Click(sender As Object, e As EventArgs) Handles ButtonHHInc2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -881,7 +883,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonHHDec2_Click(sender As Object, e As EventArgs) Handles ButtonHHDec2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -902,7 +904,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonMMInc2_Click(sender As Object, e As EventArgs) Handles ButtonMMInc2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -920,7 +922,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonMMDec2_Click(sender As Object, e As EventArgs) Handles ButtonMMDec2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -941,7 +943,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonSSInc2_Click(sender As Object, e As EventArgs) Handles ButtonSSInc2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -958,7 +960,7 @@ Public Class GoStreamTimer
 
     Private Sub ButtonSSDec2_Click(sender As Object, e As EventArgs) Handles ButtonSSDec2.Click
 
-        PauseTimer()
+        If RadioButtonCountdownTo.Checked Then PauseTimer()
 
         Dim currentTime As TimeSpan
         If TimeSpan.TryParse(TextBoxCountdownTo.Text, currentTime) Then
@@ -1192,10 +1194,13 @@ Public Class GoStreamTimer
     End Sub
 
 
+    Private hatterFrissitesKor As Integer
     Public Async Function StartBackgroundImageUpdaterAsync() As Task
 
         If HatterkepFrissites_aktiv Then Return  ' ha már fut, nem indul újra
         HatterkepFrissites_aktiv = True
+        hatterFrissitesKor += 1
+        Dim kor As Integer = hatterFrissitesKor ' a later start replaces this loop
 
         Try
 
@@ -1207,20 +1212,20 @@ Public Class GoStreamTimer
                 End If
                 Await Task.Delay(Hatterfrissites_gyakorisag_adat)
 
-                If Not HatterkepFrissites_aktiv Then
+                If Not HatterkepFrissites_aktiv OrElse kor <> hatterFrissitesKor Then
                     Exit While
                 End If
             End While
 
         Finally
-            HatterkepFrissites_aktiv = False
+            If kor = hatterFrissitesKor Then HatterkepFrissites_aktiv = False
         End Try
 
     End Function
 
     'vmix-nek küldése
     Private Async Sub KuldesVmixnek()
-        If vMixStatus AndAlso Not (GtzipFajlnev_adat = "Click to load" AndAlso String.IsNullOrEmpty(SelectedTextBlock_adat)) Then
+        If vMixStatus AndAlso Not (GtzipFajlnev_adat = "Click to load" OrElse String.IsNullOrEmpty(SelectedTextBlock_adat)) Then
 
             Try
                 If MmssToggle_aktiv = True Then
@@ -1230,9 +1235,9 @@ Public Class GoStreamTimer
                 End If
 
                 Dim fullApiUrl = $"http://{vMixIPandPort}/api/?Function=SetText" &
-                                 $"&Input={GtzipFajlnev_adat}" &
-                                 $"&SelectedName={SelectedTextBlock_adat}" & ".Text" &
-                                 $"&Value={VisszaSzamlaloAPI}"
+                                 $"&Input={Uri.EscapeDataString(GtzipFajlnev_adat)}" &
+                                 $"&SelectedName={Uri.EscapeDataString(SelectedTextBlock_adat & ".Text")}" &
+                                 $"&Value={Uri.EscapeDataString(VisszaSzamlaloAPI)}"
                 Using response As HttpResponseMessage = Await vmix_http_kliens.GetAsync(fullApiUrl)
                     If Not response.IsSuccessStatusCode Then
                         Throw New HttpRequestException($"HTTP {(CInt(response.StatusCode))}: {response.ReasonPhrase}")

@@ -52,8 +52,8 @@ Public Class Timer_Settings
 
     Private Sub InitTimerSettings()
         cmbFontFamily.Items.AddRange(FontFamily.Families.Select(Function(f) f.Name).ToArray())
-        ' A stored family that is not installed leaves no selection. SaveSettings reads
-        ' SelectedItem and needs one.
+        ' A stored family that is not installed leaves no selection. SaveSettings then keeps the
+        ' stored family.
         cmbFontFamily.SelectedItem = Settings.FontFamily
         ' The designer sets Maximum to 300 and leaves Minimum at 0. A stored size outside 0..300
         ' makes this assignment throw.
@@ -190,7 +190,7 @@ Public Class Timer_Settings
     ''' </summary>
     Private Sub TextBoxTimerSpeed_MouseWheel(sender As Object, e As MouseEventArgs) Handles TextBoxTimerSpeed.MouseWheel
         Dim currentValue As Double
-        If Double.TryParse(TextBoxTimerSpeed.Text, currentValue) = False Then
+        If Double.TryParse(TextBoxTimerSpeed.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, currentValue) = False Then
             currentValue = 100
         End If
 
@@ -242,9 +242,8 @@ Public Class Timer_Settings
             e.SuppressKeyPress = True
 
             Dim currentValue As Double
-            ' Double.TryParse uses the current culture, so whether '.' or ',' is accepted as the
-            ' decimal separator depends on the system settings.
-            If Double.TryParse(TextBoxTimerSpeed.Text, currentValue) Then
+            ' KeyPress lets either '.' or ',' through as the decimal mark; both are read as one.
+            If Double.TryParse(TextBoxTimerSpeed.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, currentValue) Then
 
                 Dim newValue As Double = Math.Max(50, Math.Min(200, currentValue))
 
@@ -266,7 +265,7 @@ Public Class Timer_Settings
     ''' handlers.
     ''' </summary>
     Private Sub SaveSettings()
-        Settings.FontFamily = cmbFontFamily.SelectedItem.ToString()
+        If cmbFontFamily.SelectedItem IsNot Nothing Then Settings.FontFamily = cmbFontFamily.SelectedItem.ToString()
         Settings.FontSize = Convert.ToInt32(numFontSize.Value)
         Settings.FontColor = SelectedColor
         Settings.Save()
@@ -524,8 +523,8 @@ Public Class Timer_Settings
     ''' The percentages come from 60 minutes × difference. For example, 101.7 % runs about 1.02
     ''' minutes ahead after one hour of real time.
     ''' </summary>
+    Dim toolTip As New ToolTip()
     Private Sub LabelSpeed_MouseHover(sender As Object, e As EventArgs) Handles LabelSpeed.MouseHover
-        Dim toolTip As New ToolTip()
         toolTip.Show(" 1.7% difference = 1 minute in 1 hour" & vbCrLf &
                      " 3.4% difference = 2 minute in 1 hour " & vbCrLf &
                      " 5.0% difference = 3 minute in 1 hour " & vbCrLf &
@@ -690,9 +689,15 @@ Public Class Timer_Settings
         End If
     End Sub
 
-    Private Sub ButtonH2RRefresh_Click(sender As Object, e As EventArgs) Handles ButtonH2RRefresh.Click
-        LoadH2RProjectsAsync()
-
+    ''' <summary>
+    ''' Refills the lists as Load does: with loading set, then H2Ratvetel puts MainForm's project,
+    ''' cue and element back.
+    ''' </summary>
+    Private Async Sub ButtonH2RRefresh_Click(sender As Object, e As EventArgs) Handles ButtonH2RRefresh.Click
+        loading = True
+        Await LoadH2RProjectsAsync()
+        H2Ratvetel()
+        loading = False
     End Sub
 
     Private Async Sub Timer_Settings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -867,6 +872,7 @@ Public Class Timer_Settings
     ''' cue. The field name is MainForm's chosen element.
     ''' </summary>
     Private Async Sub ButtonH2Rszovegkuldes_Click(sender As Object, e As EventArgs) Handles ButtonH2Rszovegkuldes.Click
+        If CuesCombobox.SelectedItem Is Nothing Then Return
         Dim selectedText As String = CuesCombobox.SelectedItem.ToString() ' pl. "c5d9e0g0 (FENVONEX - Teams)"
         Dim cueID As String = selectedText.Split(" "c)(0)
 

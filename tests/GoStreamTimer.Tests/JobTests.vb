@@ -46,6 +46,8 @@ Public Class JobTests
         Dim main = StartMain()
         main.RadioButtonStopper.Checked = True
         main.ButtonStartTimer.PerformClick()
+        main.ButtonSSInc.PerformClick() ' the Timer field's ▲ and wheel leave the stopwatch running
+        Wheel(main.TextBoxTimer, 120)
         Assert.True(Pump(3500, Function() main.TextboxDisplayTimer.Text = "00:00:02"))
         main.ButtonStopTimer.PerformClick()
         Assert.Equal("00:00:00", main.TextboxDisplayTimer.Text)
@@ -89,6 +91,8 @@ Public Class JobTests
         main.ButtonStartTimer.PerformClick()
         Wheel(main.TextboxDisplayTimer, 120)
         Assert.Equal("01:00:03", main.TextboxDisplayTimer.Text)
+        main.ButtonSSInc2.PerformClick() ' the Countdown-to field's ▲ and wheel leave the timer running
+        Wheel(main.TextBoxCountdownTo, 120)
         Assert.True(Pump(1500, Function() main.TextboxDisplayTimer.Text = "01:00:02"))
         Assert.Empty(Dialogs)
     End Sub
@@ -105,6 +109,14 @@ Public Class JobTests
         Assert.Equal({"Keynote", "00:20:00"}, {main.LabelExcelTitle.Text, main.TextBoxTimer.Text})
         Wheel(main.LabelExcelTitle, 120)
         Assert.Equal("Opening", main.LabelExcelTitle.Text)
+
+        Using wb As New ClosedXML.Excel.XLWorkbook() ' a header row without a Timer column leaves the fields as they are
+            wb.AddWorksheet("Sheet1").Cell(1, 1).Value = "Title"
+            wb.Worksheet(1).Cell(2, 1).Value = "Break"
+            wb.SaveAs(rows)
+        End Using
+        Raise(main.LabelExcelTitle, "OnClick", EventArgs.Empty)
+        Assert.Equal({"Break", "00:05:00"}, {main.LabelExcelTitle.Text, main.TextBoxTimer.Text})
     End Sub
 
     <Fact>
@@ -139,7 +151,7 @@ Public Class JobTests
 
     <Fact>
     Sub G11_SettingsChangesAreSavedAndAppliedToTheDisplay()
-        Dim main = StartMain()
+        Dim main = StartMain("{""Timer"":{""FontFamily"":""No Such Font""}}")
         main.Kijelzo_button.PerformClick()
         Dim display = Application.OpenForms.OfType(Of GoStreamTimer_Display)().Single()
         Dim settings = OpenSettings(main)

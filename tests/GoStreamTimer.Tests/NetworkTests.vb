@@ -90,6 +90,9 @@ Public Class NetworkTests
             Dim settings = OpenSettings(main)
             settings.CuesCombobox.SelectedIndex = 1
             Assert.Equal({"c3", "body"}, {main.H2Rgrafika, main.H2Rgrafika_tartalomtipus})
+            settings.ButtonH2RRefresh.PerformClick() ' the lists are filled again, the choice stays
+            Assert.False(Pump(1000, Function() main.H2Rgrafika <> "c3"))
+            Assert.Equal({"2", "c3 (Note)"}, {h2r.Requests.Count.ToString(), settings.CuesCombobox.SelectedItem})
             settings.Close()
             settings = OpenSettings(main)
             Assert.Equal("c3 (Note)", settings.CuesCombobox.SelectedItem)
