@@ -166,6 +166,9 @@ public class SettingsWindowSendingTests
         Assert.Equal(["c2 (Big)", "c3 (Note)"], settings.CuesCombobox.Items.Cast<string>());
         settings.CuesCombobox.SelectedIndex = 1;
         Assert.Equal(("p1", "c3", "body"), (main.H2RprojektID, main.H2Rgrafika, main.H2Rgrafika_tartalomtipus));
+        Ui.Click(settings.ButtonH2RRefresh); // the lists are filled again, the choice stays
+        Assert.False(Ui.Until(() => main.H2Rgrafika != "c3", 1000));
+        Assert.Equal((2, "c3 (Note)"), (h2r.Requests.Count(r => r.StartsWith("GET /api/projects")), settings.CuesCombobox.SelectedItem as string));
         Ui.Click(settings.ButtonH2RShow);
         Assert.True(h2r.Got("POST /api/p1/graphic/c3/show"));
 

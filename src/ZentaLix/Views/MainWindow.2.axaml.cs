@@ -231,19 +231,22 @@ namespace ZentaLix.Views
             KijelzoButton.Content = Loc.T("Display on");
         }
 
+        private int _hatterFrissitesKor;
+
         /// <summary>
         /// A single loop refreshes the display background, then waits
         /// Hatterfrissites_gyakorisag_adat between refreshes. The flag blocks a second loop from
-        /// starting and is also the stop signal.
+        /// starting and is also the stop signal; a loop that a later start has replaced ends too.
         /// </summary>
         public async Task StartBackgroundImageUpdaterAsync()
         {
             if (HatterkepFrissites_aktiv) return;
             HatterkepFrissites_aktiv = true;
+            int kor = ++_hatterFrissitesKor;
 
             try
             {
-                while (HatterkepFrissites_aktiv)
+                while (HatterkepFrissites_aktiv && kor == _hatterFrissitesKor)
                 {
                     if (KijelzoFormAktivEsLathato() && HatterkepFrissites_aktiv)
                         _kijelzoForm!.UpdateBackgroundImage();
@@ -256,8 +259,8 @@ namespace ZentaLix.Views
             finally
             {
                 // The flag is cleared even if a refresh throws, so a later call can start the loop
-                // again.
-                HatterkepFrissites_aktiv = false;
+                // again; a replaced loop leaves it to the loop that replaced it.
+                if (kor == _hatterFrissitesKor) HatterkepFrissites_aktiv = false;
             }
         }
 
@@ -412,6 +415,7 @@ namespace ZentaLix.Views
                 // "00:05:00" gives five minutes.
                 _remainingTime = dt - DateTime.Today;
             }
+            _timerPauseStatus = false;
             SetTimerInterval();
             _countdownTimer.Start();
             ButtonStartTimer.IsEnabled = false;
@@ -703,7 +707,7 @@ namespace ZentaLix.Views
         private void ButtonPauseTimer_Click(object? sender, RoutedEventArgs e)
         {
             // The pause flag lets StartTimer resume from _remainingTime instead of reparsing the
-            // display.
+            // Timer field.
             _timerPauseStatus = true;
             PauseTimer();
             _startTimerRun = false;

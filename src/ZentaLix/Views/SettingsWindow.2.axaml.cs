@@ -314,6 +314,7 @@ public partial class SettingsWindow : Window
         CuesCombobox.Items.Clear();
         foreach (H2RCue cue in project.Cues)
             CuesCombobox.Items.Add(cue.Name);
+        CuesCombobox.SelectedItem = project.Cues.Any(c => c.Name == SelectedH2RCue) ? SelectedH2RCue : project.Cues[0].Name;
 
         // SetH2RCueToFirst gets the saved project and cue only when a project name is saved.
         string wanted = SelectedH2RProject;

@@ -184,7 +184,7 @@ namespace ZentaLix.Views
             // H2R Show/Hide
             ButtonH2RShow.Click += async (_, _) => await H2RShowHideAsync("show");
             ButtonH2RHide.Click += async (_, _) => await H2RShowHideAsync("hide");
-            ButtonH2RRefresh.Click += async (_, _) => await LoadH2RProjectsAsync();
+            ButtonH2RRefresh.Click += async (_, _) => await ValidateH2RIpAsync();
         }
 
         // “▶ / ▼ Label” headers expand/collapse their panel.
