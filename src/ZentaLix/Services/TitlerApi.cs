@@ -52,7 +52,7 @@ public static class TitlerApi
         // Any colon at all counts as a port being present, so only colon-free hosts get 5005
         // added.
         if (!s.Contains(':'))
-            s = $"{s}:{5005}";
+            s = $"{s}:5005";
 
         return s;
     }

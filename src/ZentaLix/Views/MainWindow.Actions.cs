@@ -102,9 +102,7 @@ namespace ZentaLix.Views
             else
             {
                 // standard way to use window open dialog (not old ShowDialog)
-                var topLevel = this.StorageProvider;
-
-                var files = await topLevel.OpenFilePickerAsync(new FilePickerOpenOptions
+                var files = await StorageProvider.OpenFilePickerAsync(new FilePickerOpenOptions
                 {
                     Title = Loc.T("Select an Excel file"),
                     AllowMultiple = false,
@@ -258,20 +256,5 @@ namespace ZentaLix.Views
                 DisplayCurrentRow();
         }
 
-    }
-
-    /// <summary>
-    /// Holds a helper for walking up the visual tree.
-    /// </summary>
-    internal static class VisualExtensions
-    {
-        /// <summary>
-        /// Returns the control's visual parent, or null when it has none, such as the root.
-        /// </summary>
-        public static Avalonia.Visual? GetVisualParentSafe(this Avalonia.Visual control)
-        {
-            // This method is already safe and doesn't throw exceptions
-            return Avalonia.VisualTree.VisualExtensions.GetVisualParent(control);
-        }
     }
 }

@@ -1,7 +1,7 @@
 /*
- * Small helpers the main window's timer code calls: the beep of a bad wheel step, the hh:mm:ss
- * format of the adjusted fields, the reset of the controls after a start that cannot run, and the
- * check that a countdown-to start leaves something to count.
+ * Small helpers the main window's timer code calls: the beep of a bad wheel step, the reset of the
+ * controls after a start that cannot run, and the check that a countdown-to start leaves something
+ * to count.
  */
 using System;
 using System.Threading.Tasks;
@@ -18,8 +18,6 @@ public partial class MainWindow : Window
         catch (Exception) { }
     }
 
-    private static string FormatHms(TimeSpan ts) => FormatTime(ts);
-
     /// <summary>Puts the timer and its buttons back into the stopped state.</summary>
     private void StopTimerVisual()
     {
@@ -34,6 +32,6 @@ public partial class MainWindow : Window
     /// A countdown-to start goes ahead only when at least one whole second is left to count; the
     /// target time was already moved to tomorrow when it is past.
     /// </summary>
-    private Task<bool> CountdownToTimeoutMisszioBeleegyezesAsync(TimeSpan remaining)
+    private Task<bool> CountdownToHasTimeLeftAsync(TimeSpan remaining)
         => Task.FromResult(remaining >= TimeSpan.FromSeconds(1));
 }

@@ -118,7 +118,7 @@ public partial class MainWindow : Window
         {
             if (v is Button || v is ComboBox || v is RadioButton || v is TextBox)
                 return;
-            v = v.GetVisualParentSafe();
+            v = v.GetVisualParent();
         }
 
         e.Handled = true;

@@ -378,7 +378,7 @@ namespace ZentaLix.Views
         }
 
         // =====================================================================
-        // Starder (Timer / Countdown to / Time / Stopper)
+        // Start (Timer / Countdown to / Time / Stopper)
         // =====================================================================
         private void ButtonStartTimer_Click(object? sender, RoutedEventArgs e)
         {
@@ -449,9 +449,9 @@ namespace ZentaLix.Views
             // A time already past today counts down to that time tomorrow.
             if (remaining.TotalSeconds < 0) remaining = remaining.Add(TimeSpan.FromDays(1));
 
-            // The countdown starts only if CountdownToTimeoutMisszioBeleegyezesAsync returns true;
+            // The countdown starts only if CountdownToHasTimeLeftAsync returns true;
             // otherwise the controls are reset through StopTimerVisual.
-            if (await CountdownToTimeoutMisszioBeleegyezesAsync(remaining))
+            if (await CountdownToHasTimeLeftAsync(remaining))
             {
                 _remainingTime = remaining;
                 SetTimerInterval();
@@ -616,14 +616,14 @@ namespace ZentaLix.Views
         {
             var (ok, dt, _) = InputParser.TryParseTime(TextBoxTimer.Text);
             if (!ok) { if (beepOnError) Beep(); return; }
-            TextBoxTimer.Text = FormatHms(ApplyIncrement(dt - DateTime.Today, increment, up));
+            TextBoxTimer.Text = FormatTime(ApplyIncrement(dt - DateTime.Today, increment, up));
         }
 
         private async void AdjustCountdownToField(TimeSpan increment, bool up, bool beepOnError = false)
         {
             var (ok, dt, _) = InputParser.TryParseTime(TextBoxCountdownTo.Text);
             if (!ok) { if (beepOnError) Beep(); return; }
-            TextBoxCountdownTo.Text = FormatHms(ApplyIncrement(dt - DateTime.Today, increment, up));
+            TextBoxCountdownTo.Text = FormatTime(ApplyIncrement(dt - DateTime.Today, increment, up));
         }
 
         /// <summary>

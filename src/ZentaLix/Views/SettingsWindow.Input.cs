@@ -143,7 +143,6 @@ public partial class SettingsWindow : Window
         try
         {
             using var r = await HttpClients.H2R.PostAsync(url, null);
-            _ = r.IsSuccessStatusCode;
         }
         catch
         {

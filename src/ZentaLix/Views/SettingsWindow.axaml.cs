@@ -88,8 +88,7 @@ public partial class SettingsWindow : Window
         if (string.IsNullOrEmpty(e.Text) || sender is not TextBox tb)
             return;
 
-        string typed = e.Text;
-        foreach (char c in typed)
+        foreach (char c in e.Text)
         {
             if (char.IsDigit(c)) continue;
             if ((c == '.' || c == ',') && !((tb.Text ?? "").Contains('.') || (tb.Text ?? "").Contains(','))) continue;
@@ -473,12 +472,6 @@ public partial class SettingsWindow : Window
                 _mainForm.H2Rgrafika_tartalomtipus = s;
         }
     }
-
-    /// <summary>
-    /// Shows or hides the chosen cue through ApplyH2rCueAction, which posts to the graphic as the
-    /// Visual Basic program does; failures are ignored there.
-    /// </summary>
-    private Task H2RShowHideAsync(string action) => ApplyH2rCueAction(action);
 
     /// <summary>
     /// H2R Graphics has no address setting (it is always localhost:4001), so checking it means

@@ -182,8 +182,8 @@ namespace ZentaLix.Views
             CuesCombobox.SelectionChanged += CuesCombobox_SelectionChanged;
 
             // H2R Show/Hide
-            ButtonH2RShow.Click += async (_, _) => await H2RShowHideAsync("show");
-            ButtonH2RHide.Click += async (_, _) => await H2RShowHideAsync("hide");
+            ButtonH2RShow.Click += async (_, _) => await ApplyH2rCueAction("show");
+            ButtonH2RHide.Click += async (_, _) => await ApplyH2rCueAction("hide");
             ButtonH2RRefresh.Click += async (_, _) => await ValidateH2RIpAsync();
         }
 

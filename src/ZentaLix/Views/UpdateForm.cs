@@ -25,7 +25,7 @@ public partial class UpdateForm : Window
         Loc.Attach(this);
     }
 
-    public UpdateForm(string version, string updateUrl) : this()
+    public UpdateForm(string message, string updateUrl) : this()
     {
         _updateUrl = updateUrl ?? string.Empty;
         // A link equal to the fixed donation address gives the title "Donation"; any other link
@@ -33,7 +33,7 @@ public partial class UpdateForm : Window
         string title = Loc.T(_updateUrl == "https://buymeacoffee.com/sample-maker" ? "Donation" : "Update available");
         Title = title;
         TitleText.Text = title;
-        LblMessage.Text = version ?? string.Empty;
+        LblMessage.Text = message ?? string.Empty;
         LinkLabel.Text = _updateUrl;
     }
 
