@@ -1,5 +1,5 @@
 /*
- * The second display (Z9) as the main window opens it, then the rules it rests on: moving and
+ * The second display as the main window opens it, then the rules it rests on: moving and
  * saving the time's position, the background image refresh, flashing at the end of a countdown,
  * the message bar's flash modes and switching the language of the open windows.
  */
@@ -21,7 +21,7 @@ namespace ZentaLix.Tests;
 
 public class DisplayWindowTests
 {
-    [AvaloniaFact] // Z9
+    [AvaloniaFact]
     public void Display_OpensFullScreenAndShowsTheRunningTimeAsSet()
     {
         var w = Ui.Main("""{"Timer":{"FontFamily":"Arial","FontSize":90,"ColorArgb":-65536,"XPosition":100,"YPosition":50,"PictureBoxBackColor":-16776961}}""");

@@ -1,7 +1,7 @@
 /*
- * One test per job of the main window (Z1-Z8, Z10, Z11, Z16-Z18), driven through its own buttons,
- * keys and wheel as the program wires them. TimerSpeed_adat 1000 % makes a counted second last
- * 100 ms, so the timers run quickly.
+ * One test per job of the main window, driven through its own buttons, keys and wheel as the
+ * program wires them. TimerSpeed_adat 1000 % makes a counted second last 100 ms, so the timers run
+ * quickly.
  */
 using System;
 using System.IO;
@@ -22,7 +22,7 @@ namespace ZentaLix.Tests;
 
 public class MainWindowTests
 {
-    [AvaloniaFact] // Z1
+    [AvaloniaFact]
     public void Start_CreatesTheSettingsFileCountsRunsShowsTheDonationAndASavedError()
     {
         Ui.Main(json: null);
@@ -43,7 +43,7 @@ public class MainWindowTests
         error.Close();
     }
 
-    [AvaloniaFact] // Z2
+    [AvaloniaFact]
     public void Clock_ShowsTheTimeOfDayEverySecond()
     {
         var w = Ui.Main();
@@ -52,7 +52,7 @@ public class MainWindowTests
         Assert.InRange((DateTime.Now.TimeOfDay - shown).TotalSeconds, -1, 2);
     }
 
-    [AvaloniaFact] // Z3
+    [AvaloniaFact]
     public void TimerMode_StartsPausesResumesAndStopsFromTheTimerField()
     {
         var w = Ui.Main();
@@ -85,7 +85,7 @@ public class MainWindowTests
         Assert.True(Ui.Until(() => w.TextboxDisplayTimer.Text == "00:00:04"));
     }
 
-    [AvaloniaFact] // Z4
+    [AvaloniaFact]
     public void Stopwatch_CountsUpAndStopResetsIt()
     {
         var w = Ui.Main();
@@ -97,7 +97,7 @@ public class MainWindowTests
         Assert.Equal("00:00:00", w.TextboxDisplayTimer.Text);
     }
 
-    [AvaloniaFact] // Z5
+    [AvaloniaFact]
     public void CountdownTo_CountsDownToTheTimeOfDay()
     {
         var w = Ui.Main();
@@ -108,7 +108,7 @@ public class MainWindowTests
         Assert.InRange(Ui.Time(w.TextboxDisplayTimer.Text), TimeSpan.Parse("00:59:55"), TimeSpan.Parse("01:00:00"));
     }
 
-    [AvaloniaFact] // Z6
+    [AvaloniaFact]
     public void ExactTime_TheDisplayFollowsTheClockOnceStarted()
     {
         var w = Ui.Main();
@@ -119,7 +119,7 @@ public class MainWindowTests
         Assert.False(w.ButtonStartTimer.IsEnabled);
     }
 
-    [AvaloniaFact] // Z7
+    [AvaloniaFact]
     public void Adjusting_ButtonsAndWheelStepHoursMinutesSeconds()
     {
         var w = Ui.Main();
@@ -141,7 +141,7 @@ public class MainWindowTests
         Assert.Equal("00:03:00", w.TextboxDisplayTimer.Text);
     }
 
-    [AvaloniaFact] // Z8
+    [AvaloniaFact]
     public void SpreadsheetRows_FillTitleAndFieldsAndStep()
     {
         var w = Ui.Main();
@@ -164,7 +164,7 @@ public class MainWindowTests
         Assert.Contains("An error occurred while loading the Excel file", Ui.Message(Ui.WaitFor<MessageDialog>()));
     }
 
-    [AvaloniaFact] // Z10
+    [AvaloniaFact]
     public void Identify_ShowsANumberOnEveryScreenForTwoSeconds()
     {
         var w = Ui.Main();
@@ -177,7 +177,7 @@ public class MainWindowTests
         Assert.True(Ui.Until(() => !overlay.IsVisible, 1500));
     }
 
-    [AvaloniaFact] // Z11
+    [AvaloniaFact]
     public void MessageBar_EnterShowsEscHidesAndTheMessageIsRestoredAtStart()
     {
         var w = Ui.Main("""{"Message":{"FontSize":30,"ColorArgb":-256,"BackColorArgb":-16777216}}""");
@@ -206,7 +206,7 @@ public class MainWindowTests
         Assert.True(Ui.Display(w)!.MessageBar.IsVisible);
     }
 
-    [AvaloniaFact] // Z16
+    [AvaloniaFact]
     public void Help_OpensTheManualAlsoForALanguageWithoutItsOwn()
     {
         var w = Ui.Main("""{"General":{"Language":"hu"}}""");
@@ -216,7 +216,7 @@ public class MainWindowTests
         Assert.StartsWith("# ZentaLix - User Manual", text.Text);
     }
 
-    [AvaloniaFact] // Z17
+    [AvaloniaFact]
     public async Task UpdateCheck_ANewerVersionOnTheServerShowsTheDownloadLink()
     {
         using var server = new HttpListener();
@@ -244,7 +244,7 @@ public class MainWindowTests
         await Task.CompletedTask;
     }
 
-    [AvaloniaFact] // Z18
+    [AvaloniaFact]
     public void Closing_StopsTimersClosesTheDisplayAndSavesVmixOff()
     {
         var w = Ui.Main("""{"vMix":{"vMixEnableToggle":true}}""");

@@ -1,7 +1,7 @@
 /*
- * vMix (Z13), VU Titler (Z14) and H2R Graphics (Z15) as the settings window and the main window
- * join them, each against an HTTP listener on this machine that answers like the program's host
- * and keeps every request, so what the program sent is read back. H2R has no address setting: its
+ * vMix, VU Titler and H2R Graphics as the settings window and the main window join them, each
+ * against an HTTP listener on this machine that answers like the program's host and keeps every
+ * request, so what the program sent is read back. H2R has no address setting: its
  * listener takes localhost:4001, which must be free while the tests run.
  */
 using System;
@@ -67,7 +67,7 @@ public class SettingsWindowSendingTests
     private static string Addresses(int vmix, int titler) =>
         $$$"""{"vMix":{"ManualAddress":"127.0.0.1:{{{vmix}}}"},"Titler":{"Address":"127.0.0.1:{{{titler}}}"}}""";
 
-    [AvaloniaFact] // Z13
+    [AvaloniaFact]
     public void Vmix_TitleInputsAndFieldsStatusCheckAndSetTextOnEveryTick()
     {
         const string api = """
@@ -109,7 +109,7 @@ public class SettingsWindowSendingTests
         Assert.Equal(("", "", "127.0.0.1:8088"), (settings.TextBoxVmixIp.Text, Ui.Saved.VmixManualAddress, main.VMixIPandPort));
     }
 
-    [AvaloniaFact] // Z14
+    [AvaloniaFact]
     public void Titler_TemplatesBlocksKeyStatusCheckSetTextAndAddressClicks()
     {
         const string json = """
@@ -151,7 +151,7 @@ public class SettingsWindowSendingTests
         Assert.True(Ui.Until(() => main.BorderTitlerStatus.Background == Brushes.Red && main.TitlerStatusText.Text == "x"));
     }
 
-    [AvaloniaFact] // Z15
+    [AvaloniaFact]
     public void H2R_ProjectsCuesShowHideRestoredOnReopenAndUpdateOnEveryTick()
     {
         const string projects = """

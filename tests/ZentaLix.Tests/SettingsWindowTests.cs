@@ -1,5 +1,5 @@
 /*
- * The settings window (Z12) as the main window opens it: every change lands in i-lastdata.json, in
+ * The settings window as the main window opens it: every change lands in i-lastdata.json, in
  * the main window and on the open display, and comes back when the window reopens; the language
  * switches every open window and is saved; the speed box and the address boxes refuse bad text
  * with one message each (found among the open windows and closed, so no test waits on it).
@@ -45,7 +45,7 @@ public class SettingsWindowTests
         return text;
     }
 
-    [AvaloniaFact] // Z12
+    [AvaloniaFact]
     public void Settings_AreSavedAppliedToTheDisplayAndShownAgainOnReopen()
     {
         var main = Ui.Main(Loopback);
