@@ -53,7 +53,7 @@ Public Class GoStreamTimer
         CustomTitleBar.CreateCustomTitleBar(Me, "FENVONEX▶Timer")
         CheckAndCreateDefaultJson()
 
-        settings = New TimerSettingsManager(Path.Combine(Application.StartupPath, "i-lastdata.json"))
+        settings = New TimerSettingsManager(positionFile)
         EllenorizEsNovelNumberOfRuns()
         MmssToggle_aktiv = settings.MmssToggle
         AlignCentre_aktiv = settings.AlignCentre
@@ -129,13 +129,10 @@ Public Class GoStreamTimer
                 Dim versionElement As JsonElement
 
                 If data.TryGetProperty("verzio", versionElement) Then
-                    versionElement = data.GetProperty("verzio")
-
                     Dim versionString = versionElement.GetString()
 
                     If Not String.IsNullOrEmpty(versionString) Then
-                        Dim latestVersion As New Version(versionString)
-                        Return latestVersion
+                        Return New Version(versionString)
                     End If
                 End If
             End Using
@@ -362,7 +359,7 @@ Public Class GoStreamTimer
         Dim screens = Screen.AllScreens
 
         For i = 0 To screens.Length - 1
-            Dim idLabel As New Form With {
+            Dim idForm As New Form With {
             .TopMost = True,
             .FormBorderStyle = FormBorderStyle.None,
             .StartPosition = FormStartPosition.Manual,
@@ -382,16 +379,16 @@ Public Class GoStreamTimer
             .Location = New Point(10, 10)
         }
 
-            idLabel.Controls.Add(numberLabel)
+            idForm.Controls.Add(numberLabel)
 
-            idLabel.Show()
+            idForm.Show()
 
             Dim timer As New Timer With {
             .Interval = 2000
         }
 
             AddHandler timer.Tick, Sub(sender2, e2)
-                                       idLabel.Close()
+                                       idForm.Close()
                                        timer.Stop()
                                    End Sub
 
@@ -456,8 +453,8 @@ Public Class GoStreamTimer
         If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
             LoadExcelData(fullFilePath)
             DisplayCurrentRow()
-            Dim notifyIcon As New ToolTip()
-            notifyIcon.Show("    ✅ Excel file reloaded    ", LabelExcelTitle, 40, 15, 1500) ' 1,5 másodperc után eltűnik
+            Dim reloadTip As New ToolTip()
+            reloadTip.Show("    ✅ Excel file reloaded    ", LabelExcelTitle, 40, 15, 1500) ' 1,5 másodperc után eltűnik
         Else
             Using openFileDialog As New OpenFileDialog
                 openFileDialog.Filter = "Excel fájlok (*.xlsx)|*.xlsx"
@@ -741,7 +738,7 @@ Public Class GoStreamTimer
         End If
     End Sub
 
-    Private Sub LabelTitle_MouseWheel(sender As Object, e As MouseEventArgs) Handles LabelExcelTitle.MouseWheel
+    Private Sub LabelExcelTitle_MouseWheel(sender As Object, e As MouseEventArgs) Handles LabelExcelTitle.MouseWheel
         If e.Delta < 0 Then
             xlsx_next.PerformClick()
         ElseIf e.Delta > 0 Then

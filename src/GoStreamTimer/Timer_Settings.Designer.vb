@@ -51,7 +51,7 @@ Partial Class Timer_Settings
         LabelSpeed = New Label()
         GroupBoxvMixSettings = New GroupBox()
         Labelgtzip = New Label()
-        LabeltgzipPath = New Label()
+        LabelGtzipPath = New Label()
         GroupBox1 = New GroupBox()
         ButtonH2RRefresh = New Button()
         Label9 = New Label()
@@ -375,7 +375,7 @@ Partial Class Timer_Settings
         ' GroupBoxvMixSettings
         ' 
         GroupBoxvMixSettings.Controls.Add(Labelgtzip)
-        GroupBoxvMixSettings.Controls.Add(LabeltgzipPath)
+        GroupBoxvMixSettings.Controls.Add(LabelGtzipPath)
         GroupBoxvMixSettings.Controls.Add(TextBlockComboBox)
         GroupBoxvMixSettings.Controls.Add(Label_vMix)
         GroupBoxvMixSettings.Controls.Add(UC_Togglelabel_vMixmmss)
@@ -400,17 +400,17 @@ Partial Class Timer_Settings
         Labelgtzip.TabIndex = 129
         Labelgtzip.Text = "Gtzip file"
         ' 
-        ' LabeltgzipPath
+        ' LabelGtzipPath
         ' 
-        LabeltgzipPath.BackColor = Color.Black
-        LabeltgzipPath.Font = New Font("Segoe UI", 9F)
-        LabeltgzipPath.ForeColor = Color.Lime
-        LabeltgzipPath.Location = New Point(80, 53)
-        LabeltgzipPath.Name = "LabeltgzipPath"
-        LabeltgzipPath.Size = New Size(186, 23)
-        LabeltgzipPath.TabIndex = 128
-        LabeltgzipPath.Text = "Click to load"
-        LabeltgzipPath.TextAlign = ContentAlignment.MiddleLeft
+        LabelGtzipPath.BackColor = Color.Black
+        LabelGtzipPath.Font = New Font("Segoe UI", 9F)
+        LabelGtzipPath.ForeColor = Color.Lime
+        LabelGtzipPath.Location = New Point(80, 53)
+        LabelGtzipPath.Name = "LabelGtzipPath"
+        LabelGtzipPath.Size = New Size(186, 23)
+        LabelGtzipPath.TabIndex = 128
+        LabelGtzipPath.Text = "Click to load"
+        LabelGtzipPath.TextAlign = ContentAlignment.MiddleLeft
         ' 
         ' GroupBox1
         ' 
@@ -632,7 +632,7 @@ Partial Class Timer_Settings
     Friend WithEvents UC_Togglelabel_TimerCentre As UC_Togglelabel
     Friend WithEvents GroupBoxTimerSettings As GroupBox
     Friend WithEvents GroupBoxvMixSettings As GroupBox
-    Friend WithEvents LabeltgzipPath As Label
+    Friend WithEvents LabelGtzipPath As Label
     Friend WithEvents Labelgtzip As Label
     Friend WithEvents LabelSpeed As Label
     Friend WithEvents Label5 As Label

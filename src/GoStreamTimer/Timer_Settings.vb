@@ -37,16 +37,16 @@ Public Class Timer_Settings
     ''' "b   a", then "   ab", then back to "ab". Names that fit the label are shown unchanged.
     ''' </summary>
     Private Sub MarqueeTimer_Tick(sender As Object, e As EventArgs) Handles MarqueeTimer.Tick
-        Dim fullWidth As Integer = TextRenderer.MeasureText(marqueeText, LabeltgzipPath.Font).Width
-        Dim labelWidth As Integer = LabeltgzipPath.Width
+        Dim fullWidth As Integer = TextRenderer.MeasureText(marqueeText, LabelGtzipPath.Font).Width
+        Dim labelWidth As Integer = LabelGtzipPath.Width
 
         If fullWidth > labelWidth Then
             marqueeOffset += 1
             If marqueeOffset > marqueeText.Length Then marqueeOffset = 0
             Dim displayText As String = marqueeText.Substring(marqueeOffset) & "   " & marqueeText.Substring(0, marqueeOffset)
-            LabeltgzipPath.Text = displayText
+            LabelGtzipPath.Text = displayText
         Else
-            LabeltgzipPath.Text = marqueeText
+            LabelGtzipPath.Text = marqueeText
         End If
     End Sub
 
@@ -181,7 +181,7 @@ Public Class Timer_Settings
     End Sub
 
     Private Sub Labelgtzip_Click(sender As Object, e As EventArgs) Handles Labelgtzip.Click
-        LabeltgzipPath_Click(Nothing, Nothing)
+        LabelGtzipPath_Click(Nothing, Nothing)
     End Sub
 
     ''' <summary>
@@ -272,7 +272,7 @@ Public Class Timer_Settings
         If MainForm IsNot Nothing Then MainForm.FrissitKijelzoFormot()
     End Sub
 
-    Private Sub LabeltgzipPath_Click(sender As Object, e As EventArgs) Handles LabeltgzipPath.Click
+    Private Sub LabelGtzipPath_Click(sender As Object, e As EventArgs) Handles LabelGtzipPath.Click
         Using openFileDialog As New OpenFileDialog()
             openFileDialog.Filter = "GTZip files (*.gtzip)|*.gtzip"
             openFileDialog.Title = "Válassz egy GTZip fájlt"
@@ -286,7 +286,7 @@ Public Class Timer_Settings
                 MainForm.GtzipPath_adat = selectedGtzipPath
                 MainForm.GtzipFajlnev_adat = System.IO.Path.GetFileName(Settings.GtzipPath)
                 LoadTextBlockNames(selectedGtzipPath)
-                LabeltgzipPath.Text = System.IO.Path.GetFileName(Settings.GtzipPath)
+                LabelGtzipPath.Text = System.IO.Path.GetFileName(Settings.GtzipPath)
             End If
         End Using
     End Sub

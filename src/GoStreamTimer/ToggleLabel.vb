@@ -33,7 +33,7 @@ Public Class ToggleLabel
         ' Padding beállítása 0, 0, 0, 0
         lblDisplay.Padding = New Padding(0, 0, 0, 0)
 
-        ' Bejegyzés a felhasználói élményhez: Az Autoresize beállítása false
+        ' Bejegyzés a felhasználói élményhez: Az AutoSize beállítása false
         lblDisplay.AutoSize = False
         lblDisplay.TextAlign = ContentAlignment.MiddleLeft
 
