@@ -3,7 +3,7 @@ Public Class JobTests
     Inherits UiTest
 
     <Fact>
-    Sub G1_StartShowsTitleBarWritesSettingsAndCountsTheRun()
+    Sub StartShowsTitleBarWritesSettingsAndCountsTheRun()
         Dim main = StartMain()
         Assert.Equal(FormBorderStyle.None, main.FormBorderStyle)
         Assert.Equal("FENVONEX▶Timer", main.Controls("CustomTitleBar").Controls("TitleLabel").Text)
@@ -14,7 +14,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G2_ClockShowsTheCurrentTime()
+    Sub ClockShowsTheCurrentTime()
         Dim main = StartMain()
         main.TextBoxExactTime.Text = ""
         Assert.True(Pump(1500, Function() main.TextBoxExactTime.Text <> ""))
@@ -23,7 +23,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G3_TimerCountsDownPausesResumesAndStops()
+    Sub TimerCountsDownPausesResumesAndStops()
         Dim main = StartMain()
         main.TimerSpeed_adat = "200"
         main.TextBoxTimer.Text = "00:01:00"
@@ -42,7 +42,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G4_StopwatchCountsUpAndStopResetsIt()
+    Sub StopwatchCountsUpAndStopResetsIt()
         Dim main = StartMain()
         main.RadioButtonStopper.Checked = True
         main.ButtonStartTimer.PerformClick()
@@ -54,7 +54,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G5_CountdownToCountsDownToTheTimeOfDay()
+    Sub CountdownToCountsDownToTheTimeOfDay()
         Dim main = StartMain()
         main.RadioButtonCountdownTo.Checked = True
         main.TextBoxCountdownTo.Text = DateTime.Now.AddMinutes(30).ToString("HH:mm:ss")
@@ -63,7 +63,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G6_ExactTimeFollowsTheClockOnceStarted()
+    Sub ExactTimeFollowsTheClockOnceStarted()
         Dim main = StartMain()
         main.RadioButtonTime.Checked = True
         Pump(1200)
@@ -74,7 +74,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G7_ButtonsAndWheelAdjustBothFieldsAndTheRunningDisplay()
+    Sub ButtonsAndWheelAdjustBothFieldsAndTheRunningDisplay()
         Dim main = StartMain()
         main.ButtonHHInc.PerformClick()
         main.ButtonMMInc.PerformClick()
@@ -98,7 +98,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G8_ClickLoadsASpreadsheetWhoseRowsFillTheFieldsAndStep()
+    Sub ClickLoadsASpreadsheetWhoseRowsFillTheFieldsAndStep()
         Dim rows = Path.Combine(Dir, "rows.xlsx")
         WriteXlsx(rows, {"Opening", "00:05:00"}, {"Keynote", "00:20:00"})
         Dim main = StartMain()
@@ -120,7 +120,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G9_DisplayOpensOnTheChosenScreenShowsTheRunningTimeAndCloses()
+    Sub DisplayOpensOnTheChosenScreenShowsTheRunningTimeAndCloses()
         Dim main = StartMain("{""Timer"":{""FontFamily"":""Arial"",""FontSize"":80,""ColorArgb"":-65536,""PictureBoxBackColor"":-16776961}}")
         main.Kijelzo_button.PerformClick()
         Dim display = Application.OpenForms.OfType(Of GoStreamTimer_Display)().Single()
@@ -139,7 +139,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G10_IdentifyShowsANumberOnEveryScreenForTwoSeconds()
+    Sub IdentifyShowsANumberOnEveryScreenForTwoSeconds()
         Dim main = StartMain()
         main.kepernyo_ellenorzes.PerformClick()
         Dim overlays = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Controls.Count = 1 AndAlso f.Controls(0).Text = "1").ToList()
@@ -150,7 +150,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G11_SettingsChangesAreSavedAndAppliedToTheDisplay()
+    Sub SettingsChangesAreSavedAndAppliedToTheDisplay()
         Dim main = StartMain("{""Timer"":{""FontFamily"":""No Such Font""}}")
         main.Kijelzo_button.PerformClick()
         Dim display = Application.OpenForms.OfType(Of GoStreamTimer_Display)().Single()
@@ -174,7 +174,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub G15_ClosingStopsTheTimersClosesTheOtherWindowsAndSavesVmixOff()
+    Sub ClosingStopsTheTimersClosesTheOtherWindowsAndSavesVmixOff()
         Dim main = StartMain("{""vMix"":{""vMixEnableToggle"":true}}")
         main.Kijelzo_button.PerformClick()
         Dim display = Application.OpenForms.OfType(Of GoStreamTimer_Display)().Single()

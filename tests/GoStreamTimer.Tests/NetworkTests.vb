@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Threading
 
 ''' <summary>
-''' G12 vMix and G13 H2R Graphics, each against a listener that records what the program sends.
+''' vMix and H2R Graphics, each against a listener that records what the program sends.
 ''' GoStreamTimer takes its vMix address from the first network interface that is up, so these
 ''' run only inside a network namespace of their own: tests/run.sh makes it, with the address in
 ''' GST_NETNS_ADDR, and the H2R listener sits on that namespace's own 127.0.0.1.
@@ -17,14 +17,14 @@ Public Class NetworkTests
     Private Shared ReadOnly Address As String = Environment.GetEnvironmentVariable("GST_NETNS_ADDR")
 
     <Fact>
-    Sub G12_VmixGetsTheTimeInTheTimerBlockOfTheGtzipInput()
+    Sub VmixGetsTheTimeInTheTimerBlockOfTheGtzipInput()
         Dim gtzip = WriteGtzip("Timer.gtzip", "<Document><TextBlock Name=""Title""/><TextBlock Name=""Clock time""/><TextBlock Name=""Timer1""/></Document>")
         Dim main = StartMain()
         Assert.Equal(Address, main.IPlabel.Text)
         Using vmix As New Listener($"http://{Address}:8088/", Function(url) "<vmix><inputs/></vmix>")
             Dim settings = OpenSettings(main)
             OnDialog = PickFile(gtzip)
-            Raise(settings.LabeltgzipPath, "OnClick", EventArgs.Empty)
+            Raise(settings.LabelGtzipPath, "OnClick", EventArgs.Empty)
             Assert.Equal({"Title", "Clock time", "Timer1"}, settings.TextBlockComboBox.Items.Cast(Of String)())
             Assert.Equal("Timer1", settings.TextBlockComboBox.SelectedItem)
 
@@ -43,7 +43,7 @@ Public Class NetworkTests
         Assert.Equal(Address, main.IPlabel.Text)
         Dim settings = OpenSettings(main)
         OnDialog = PickFile(WriteGtzip("Empty.gtzip", Nothing))
-        Raise(settings.LabeltgzipPath, "OnClick", EventArgs.Empty)
+        Raise(settings.LabelGtzipPath, "OnClick", EventArgs.Empty)
         Assert.Equal("MessageBoxForm: Error", Dialogs.Last())
         Using vmix As New Listener($"http://{Address}:8088/", Function(url) "<vmix/>")
             Raise(settings.Label_vMix, "OnClick", EventArgs.Empty)
@@ -60,7 +60,7 @@ Public Class NetworkTests
         "{""id"":""c3"",""type"":""message"",""label"":""Note"",""body"":""""}]}}"
 
     <Fact>
-    Sub G13_H2rListsCuesShowsHidesAndGetsTheTimeEveryTick()
+    Sub H2rListsCuesShowsHidesAndGetsTheTimeEveryTick()
         Using h2r As New Listener("http://+:4001/", Function(url) If(url = "/api/projects", Projects, "{}"))
             Dim main = StartMain()
             Dim settings = OpenSettings(main)

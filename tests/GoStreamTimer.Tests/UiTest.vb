@@ -144,7 +144,7 @@ Public MustInherit Class UiTest
         Pump(50)
         watcher?.Dispose()
         RemoveHandler Application.ThreadException, AddressOf OnThreadException
-        ' Closing the main form disposes the program's shared HTTP clients (G15); the next test
+        ' Closing the main form disposes the program's shared HTTP clients; the next test
         ' gets new ones, as a new start of the program would.
         Dim program = GetType(GoStreamTimer.GoStreamTimer).Assembly.GetType("GoStreamTimer.SajatHasznosModule")
         For Each name In {"H2R_http_kliens", "vmix_http_kliens"}
