@@ -62,7 +62,7 @@ public partial class SettingsWindow : Window
         e.Handled = true;
         ApplyBackgroundRefresh(value);
         // Runs only after the clamped value has been written back to the box and to _mainForm.
-        await ValidateH2RIpAsync();
+        await ReloadH2RProjectsAsync();
     }
 
     private void ApplyBackgroundRefresh(int value)
@@ -478,7 +478,7 @@ public partial class SettingsWindow : Window
     /// asking it for its projects again. As on opening, the lists are refilled with _loading set
     /// and the chosen project, cue and field are put back; an unreachable H2R changes nothing.
     /// </summary>
-    private async Task ValidateH2RIpAsync()
+    private async Task ReloadH2RProjectsAsync()
     {
         string? json = await FetchH2RProjectsAsync();
         _loading = true;

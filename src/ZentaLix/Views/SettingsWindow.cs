@@ -184,7 +184,7 @@ namespace ZentaLix.Views
             // H2R Show/Hide
             ButtonH2RShow.Click += async (_, _) => await ApplyH2rCueAction("show");
             ButtonH2RHide.Click += async (_, _) => await ApplyH2rCueAction("hide");
-            ButtonH2RRefresh.Click += async (_, _) => await ValidateH2RIpAsync();
+            ButtonH2RRefresh.Click += async (_, _) => await ReloadH2RProjectsAsync();
         }
 
         // “▶ / ▼ Label” headers expand/collapse their panel.
