@@ -190,7 +190,7 @@ Public Class Timer_Settings
     ''' </summary>
     Private Sub TextBoxTimerSpeed_MouseWheel(sender As Object, e As MouseEventArgs) Handles TextBoxTimerSpeed.MouseWheel
         Dim currentValue As Double
-        If Double.TryParse(TextBoxTimerSpeed.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, currentValue) = False Then
+        If TryParseSpeed(TextBoxTimerSpeed.Text, currentValue) = False Then
             currentValue = 100
         End If
 
@@ -237,13 +237,19 @@ Public Class Timer_Settings
         End If
     End Sub
 
+    ''' <summary>
+    ''' KeyPress lets either '.' or ',' through as the decimal mark; both are read as one.
+    ''' </summary>
+    Private Shared Function TryParseSpeed(text As String, ByRef value As Double) As Boolean
+        Return Double.TryParse(text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, value)
+    End Function
+
     Private Sub TextBoxTimerSpeed_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBoxTimerSpeed.KeyDown
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
 
             Dim currentValue As Double
-            ' KeyPress lets either '.' or ',' through as the decimal mark; both are read as one.
-            If Double.TryParse(TextBoxTimerSpeed.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, currentValue) Then
+            If TryParseSpeed(TextBoxTimerSpeed.Text, currentValue) Then
 
                 Dim newValue As Double = Math.Max(50, Math.Min(200, currentValue))
 
@@ -519,11 +525,11 @@ Public Class Timer_Settings
         End If
     End Sub
 
+    Dim toolTip As New ToolTip()
     ''' <summary>
     ''' The percentages come from 60 minutes × difference. For example, 101.7 % runs about 1.02
     ''' minutes ahead after one hour of real time.
     ''' </summary>
-    Dim toolTip As New ToolTip()
     Private Sub LabelSpeed_MouseHover(sender As Object, e As EventArgs) Handles LabelSpeed.MouseHover
         toolTip.Show(" 1.7% difference = 1 minute in 1 hour" & vbCrLf &
                      " 3.4% difference = 2 minute in 1 hour " & vbCrLf &
